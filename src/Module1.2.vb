@@ -488,7 +488,7 @@ Partial Module Module1
             Call UnBalancedCheck(nozzleno, errorcounter)
 
             If bBalancedTees = False And bRepeat = False And bResearchVersion = True Then
-                erroRarray = Nothing
+                Array.Clear(erroRarray, 0, erroRarray.Length)
                 errorcounter = 0
             End If
 

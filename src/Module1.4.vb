@@ -212,6 +212,68 @@ Start:
         End If
 Stop1:
     End Sub
+
+	'Read the settings and the section data from DataIn.tmp
+    Public Sub InputFromFile()
+        Dim iFileIn As Short
+        Dim i As Short
+        Dim bExtendedInFile As Boolean
+
+        Call ClearAllArrays()
+        On Error GoTo erInputFile
+        iFileIn = FreeFile()
+        FileOpen(iFileIn, "DataIn.tmp", OpenMode.Input)
+        Input(iFileIn, bUnitsEng)
+        Input(iFileIn, bFixCode)
+        ' A repeated pass keeps the extended method that CalcNOVEC asked for.
+        Input(iFileIn, bExtendedInFile)
+        If Not bRepeat Then bExtendedPipe = bExtendedInFile
+        Input(iFileIn, bAutomatic)
+        Input(iFileIn, bAutoBal)
+        Input(iFileIn, strSystemType)
+        Input(iFileIn, bResearchVersion)
+        Input(iFileIn, bNozzlePortOne)
+        Input(iFileIn, bFlagUnsavedData)
+        Input(iFileIn, iNumberCyl)
+        Input(iFileIn, sWeightInCyl)
+        Input(iFileIn, sCylinderVolume)
+        Input(iFileIn, sFillDensity)
+        Input(iFileIn, TpIPE)
+        Input(iFileIn, sDeadVolume)
+        Input(iFileIn, sTimeDischarge)
+        Input(iFileIn, iTotNumberOfSections)
+        ' Each section: the fields that AUTOSORT moves with it, in its order, then the nozzle type.
+        For i = 1 To iTotNumberOfSections
+            Input(iFileIn, sSectionPipeData_a(i, 1))
+            Input(iFileIn, sSectionPipeData_a(i, 2))
+            Input(iFileIn, sSectionPipeData_a(i, 3))
+            Input(iFileIn, sSectionPipeData_a(i, 4))
+            Input(iFileIn, strSecPipeName_a(i, 1))
+            Input(iFileIn, strSecPipeName_a(i, 2))
+            Input(iFileIn, sSectionPipeData_a(i, 6))
+            Input(iFileIn, sSectionPipeData_a(i, 7))
+            Input(iFileIn, sSectionPipeData_a(i, 8))
+            Input(iFileIn, sSectionPipeData_a(i, 9))
+            Input(iFileIn, sSectionPipeData_a(i, 10))
+            Input(iFileIn, sSectionPipeData_a(i, 11))
+            Input(iFileIn, sSectionPipeData_a(i, 12))
+            Input(iFileIn, sSectionPipeData_a(i, 20))
+            Input(iFileIn, sSectionPipeData_a(i, 23))
+            Input(iFileIn, sSectionPipeData_a(i, 24))
+            Input(iFileIn, sSectionPipeData_a(i, 29))
+            Input(iFileIn, bNozzlePort16(i))
+        Next i
+        FileClose(iFileIn)
+        Exit Sub
+
+erInputFile:
+        errorcounter = errorcounter + 1
+        If errorcounter < 500 Then
+            erroRarray(errorcounter) = " Error reading input data file DataIn.tmp: " & ErrorToString()
+        End If
+        bFAT = True
+        FileClose(iFileIn)
+    End Sub
 	
 	'''''''''''''''BLOCK ONE - VB6 Revision
     Public Sub ClearAllArrays()
