@@ -1,6 +1,3 @@
-Imports Xunit
-Imports Project1.Module1
-
 ' The rules that the jobs rest on, called in Module1 itself. They share Module1's globals, so they
 ' stay in this one class, whose tests xunit runs one at a time.
 Public Class RuleTests
