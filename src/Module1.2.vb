@@ -162,8 +162,8 @@ Partial Module Module1
             sWeightInCyl = sWeightInCyl / 0.4535924
         End If
         ' Column 10 (required nozzle quantity) is converted only for design runs on non-manifold
-        ' nozzles. The reverse conversion at the end uses the same test, so the two tests must
-        ' change together.
+        ' nozzles. The reverse conversion at the end makes the same test on OVERWRITEFLAG, which
+        ' the second pass leaves alone, so the two tests must change together.
         If bUnitsEng = False Then
             For iCurrentSecInd = 1 To iTotNumberOfSections
                 sSectionPipeData_a(iCurrentSecInd, 3) = sSectionPipeData_a(iCurrentSecInd, 3) / 0.3048
@@ -1166,8 +1166,9 @@ TeeCheck:
                                 ' The partial-manifold totals are divided by the cylinder count of
                                 ' the row before the full manifold and multiplied by iNumberCyl.
                                 ' Example: 3 lb over a 2-cylinder row with 6 cylinders adds 9 lb.
-                                ' The test uses that row's count against iNumberCyl - 1.
-                                If sSectionPipeData_a(iCurrentSecInd - 1, 24) < iNumberCyl - 1 Then
+                                ' The test uses that row's count against iNumberCyl - 1, and
+                                ' skips a row that is no manifold (count 0).
+                                If sSectionPipeData_a(iCurrentSecInd - 1, 24) > 0 And sSectionPipeData_a(iCurrentSecInd - 1, 24) < iNumberCyl - 1 Then
                                     PSTOPX = PSTOPX / sSectionPipeData_a(iCurrentSecInd - 1, 24)
                                     VOLUMEbeforeTEE = VOLUMEbeforeTEE + PSTOPX * iNumberCyl
                                     PSTOPZ = PSTOPZ / sSectionPipeData_a(iCurrentSecInd - 1, 24)
@@ -1258,13 +1259,6 @@ TeeCheck:
                         End If
                     End If
 
-                    ' After 50 passes per section without settling, the pressure tolerance widens
-                    ' by 2 psi, up to 6.
-                    If ITERCOUNT > iTotNumberOfSections * 50 Then
-                        ITERCOUNT = 1
-                        If ITER < 6 Then ITER = ITER + 2
-                    End If
-
                     If CCC > 0.8 And Not bExtendedPipe And Not bResearchVersion Then
                         If bAutomatic = True Then
                             bRepeat = True
@@ -1274,6 +1268,8 @@ TeeCheck:
                         End If
                     End If
 
+                    ' Above 80% agent in pipe the traditional method widens the tolerance 2 psi
+                    ' more and fails once it passes 6. This reads ITERCOUNT before the reset below.
                     If CCC > 0.8 And Not bExtendedPipe Then
                         If ITERCOUNT > iTotNumberOfSections * 50 Then
                             ITER = ITER + 2
@@ -1293,6 +1289,13 @@ TeeCheck:
                                 GoTo FinishCalc
                             End If
                         End If
+                    End If
+
+                    ' After 50 passes per section without settling, the pressure tolerance widens
+                    ' by 2 psi, up to 6.
+                    If ITERCOUNT > iTotNumberOfSections * 50 Then
+                        ITERCOUNT = 1
+                        If ITER < 6 Then ITER = ITER + 2
                     End If
 
                     ' Relaxation step. With WPP 591 and p8 560 the next WPP is 561.55. ITER starts
@@ -1640,7 +1643,7 @@ PexCalc:
                     For iCurrentSecInd = 1 To iTotNumberOfSections
                         If sSectionPipeData_a(iCurrentSecInd, 24) > 0 And sSectionPipeData_a(iCurrentSecInd, 24) < iNumberCyl Then GoTo 14188
                         If sSectionPipeData_a(iCurrentSecInd, 24) = iNumberCyl Then
-                            If sSectionPipeData_a(iCurrentSecInd - 1, 24) < iNumberCyl - 1 Then
+                            If sSectionPipeData_a(iCurrentSecInd - 1, 24) > 0 And sSectionPipeData_a(iCurrentSecInd - 1, 24) < iNumberCyl - 1 Then
                                 PSTOPX = PSTOPX / sSectionPipeData_a(iCurrentSecInd - 1, 24)
                                 VOLUMEbeforeTEE = VOLUMEbeforeTEE + PSTOPX * iNumberCyl
                                 PSTOPZ = PSTOPZ / sSectionPipeData_a(iCurrentSecInd - 1, 24)
@@ -2003,7 +2006,8 @@ DeadVolumeCheck:
         If errorcounter < 500 Then erroRarray(errorcounter) = "Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe."
         TPS = p8 * 100
 
-        ' Limits on agent in pipe: extended at least 75%, traditional at most 80%.
+        ' Limits on agent in pipe: extended at least 75%, traditional at most 80%, either at most
+        ' 400%.
         Select Case TPS
             Case Is < 75
                 If bExtendedPipe = True Then
@@ -2015,6 +2019,10 @@ DeadVolumeCheck:
                     End If
                     bFAT = True
                 End If
+            Case Is > 400
+                errorcounter = errorcounter + 1
+                If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Pipe contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Limit is 400%."
+                bFAT = True
             Case Is > 80
                 If bExtendedPipe = False Then
                     errorcounter = errorcounter + 1
@@ -2032,10 +2040,6 @@ DeadVolumeCheck:
                     End If
                     bFAT = True
                 End If
-            Case Is > 400
-                errorcounter = errorcounter + 1
-                If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Pipe contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Limit is 400%."
-                bFAT = True
         End Select
 
         ' An unbalanced network is not allowed above 80% agent in pipe.
@@ -2247,7 +2251,7 @@ DeadVolumeCheck:
                 End If
                 Select Case XXX
                     Case Is < 0.101!
-                        bFAT = False
+                        bFAT = True
                         errorcounter = errorcounter + 1
                         If errorcounter < 500 Then
                             erroRarray(errorcounter) = "WARNING Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " Limit is 0.101 minimum"
@@ -2418,7 +2422,7 @@ FinishCalc:
                 sSectionPipeData_a(iCurrentSecInd, 13) = 0.4535924 * sSectionPipeData_a(iCurrentSecInd, 13)
                 sSectionPipeData_a(iCurrentSecInd, 14) = 6.894757 * sSectionPipeData_a(iCurrentSecInd, 14) / 100 - 1
                 sSectionPipeData_a(iCurrentSecInd, 17) = 6.894757 * sSectionPipeData_a(iCurrentSecInd, 17) / 100 - 1
-                If bFixCode = False And sSectionPipeData_a(iCurrentSecInd, 2) > 300 And sSectionPipeData_a(iCurrentSecInd, 24) = 0 Then
+                If OVERWRITEFLAG = False And sSectionPipeData_a(iCurrentSecInd, 2) > 300 And sSectionPipeData_a(iCurrentSecInd, 24) = 0 Then
                     sSectionPipeData_a(iCurrentSecInd, 10) = sSectionPipeData_a(iCurrentSecInd, 10) * 0.4535924
                 End If
             Next iCurrentSecInd

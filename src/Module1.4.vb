@@ -67,14 +67,14 @@ Partial Module Module1
                         Write(iFilePass, Str(sSectionPipeData_a(iCurrentSecInd, 4)))
                     Case 6 'column 7 is number of valves in the section
                         ' The first section is always labelled as one cylinder, whatever column 24
-                        ' holds.
+                        ' holds, and gets no tee type.
                         If iCurrentSecInd = 1 Then
                             Write(iFilePass, "1 cyl")
                         End If
                         If sSectionPipeData_a(iCurrentSecInd, 24) > 0 And iCurrentSecInd <> 1 Then
                             Write(iFilePass, Str(sSectionPipeData_a(iCurrentSecInd, 24)) & " cyl")
                         End If
-                        If sSectionPipeData_a(iCurrentSecInd, 24) <= 0 Then 'or nozzle type
+                        If sSectionPipeData_a(iCurrentSecInd, 24) <= 0 And iCurrentSecInd <> 1 Then 'or nozzle type
                             ' Codes 1 to 3 map to BHT, Side and Thru; UnBalancedCheck flags any
                             ' code above 1.
                             Select Case sSectionPipeData_a(iCurrentSecInd, 16)
