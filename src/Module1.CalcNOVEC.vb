@@ -4,7 +4,7 @@ Partial Module Module1
     ''' <summary>
     ''' Runs the whole NOVEC 1230 calculation. It validates the sections in sSectionPipeData_a,
     ''' converts metric input to English units, iterates pressures and flows, appends warnings to
-    ''' erroRarray, converts back and calls WriteResults. When bAutomatic is set and the extended
+    ''' errorArray, converts back and calls WriteResults. When bAutomatic is set and the extended
     ''' method is needed, it leaves by Exit Sub with bRepeat, bExtendedPipe and sRepeatPercentInPipe
     ''' set. On that path ListErrors and WriteResults are not called, and metric inputs stay in
     ''' English units.
@@ -68,7 +68,7 @@ Partial Module Module1
         End If
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
-            erroRarray(errorcounter) = "UL/FM Approved Calc Module Version 2.0.5 April 30, 2018"
+            errorArray(errorcounter) = "UL/FM Approved Calc Module Version 2.0.5 April 30, 2018"
         End If
         ' Each pipe schedule has 14 sizes in the pipe table. A size code maps to index size + 14 *
         ' (schedule - 1), so schedule 2, size 5 is row 19. fchoice = 56 covers four schedules.
@@ -95,7 +95,7 @@ Partial Module Module1
         If iTotNumberOfSections > 500 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "ERROR--MORE THAN 500 PIPE SECTIONS IN SYSTEM--"
+                errorArray(errorcounter) = "ERROR--MORE THAN 500 PIPE SECTIONS IN SYSTEM--"
             End If
             bFAT = True
             GoTo EndCalc
@@ -105,7 +105,7 @@ Partial Module Module1
         If iTotNumberOfSections < 3 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "The data file has incomplete pipe data."
+                errorArray(errorcounter) = "The data file has incomplete pipe data."
             End If
             bFAT = True
         End If
@@ -143,7 +143,7 @@ Partial Module Module1
         If nozzleno <= 0 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "No nozzles are specified in the pipe data."
+                errorArray(errorcounter) = "No nozzles are specified in the pipe data."
             End If
             bFAT = True
         End If
@@ -151,7 +151,7 @@ Partial Module Module1
         If sWeightInCyl <= 0 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = Str(sWeightInCyl) & " " & strQuantityUnit & " NOVEC 1230 specified.  Amount of NOVEC 1230 in storage must be great than zero " & strQuantityUnit
+                errorArray(errorcounter) = Str(sWeightInCyl) & " " & strQuantityUnit & " NOVEC 1230 specified.  Amount of NOVEC 1230 in storage must be great than zero " & strQuantityUnit
             End If
             bFAT = True
         End If
@@ -173,7 +173,7 @@ Partial Module Module1
                     sSectionPipeData_a(iCurrentSecInd, 10) = sSectionPipeData_a(iCurrentSecInd, 10) / 0.4535924
                 End If
             Next iCurrentSecInd
-            TpIPE = 1.8 * TpIPE + 32
+            TPipe = 1.8 * TPipe + 32
             sDeadVolume = sDeadVolume * 0.03531467
         End If
 
@@ -201,11 +201,11 @@ Partial Module Module1
             If sSectionPipeData_a(iCurrentSecInd, 5) > 0 Then Continue For
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(2) ERROR---PIPE SIZE MUST BE SPECIFIED FOR SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2))
+                errorArray(errorcounter) = "(2) ERROR---PIPE SIZE MUST BE SPECIFIED FOR SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2))
             End If
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "EQUIVALENT LENGTH GIVEN WITH NO PIPE SIZE"
+                errorArray(errorcounter) = "EQUIVALENT LENGTH GIVEN WITH NO PIPE SIZE"
             End If
             bFAT = True
         Next iCurrentSecInd
@@ -218,9 +218,9 @@ Partial Module Module1
                     errorcounter = errorcounter + 1
                     ' The limit is 499 because this branch writes two messages.
                     If errorcounter < 499 Then
-                        erroRarray(errorcounter) = "(21) ERROR FEED SECTION " & Str(sSectionPipeData_a(kk, 1)) & " - " & Str(sSectionPipeData_a(kk, 2)) & "MUST COME BEFORE"
+                        errorArray(errorcounter) = "(21) ERROR FEED SECTION " & Str(sSectionPipeData_a(kk, 1)) & " - " & Str(sSectionPipeData_a(kk, 2)) & "MUST COME BEFORE"
                         errorcounter = errorcounter + 1
-                        erroRarray(errorcounter) = "  SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & "IN DATA INPUT FILE"
+                        errorArray(errorcounter) = "  SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & "IN DATA INPUT FILE"
                     End If
                     bFAT = True
                 End If
@@ -234,13 +234,13 @@ Partial Module Module1
                 If sSectionPipeData_a(iCurrentSecInd, 22) < 1 Or sSectionPipeData_a(iCurrentSecInd, 22) > 4 Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "(3) ERROR---PIPE SCHEDULE CODE IN SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " IS OUTSIDE ACCEPTABLE RANGE"
+                        errorArray(errorcounter) = "(3) ERROR---PIPE SCHEDULE CODE IN SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " IS OUTSIDE ACCEPTABLE RANGE"
                     End If
                 End If
                 If sSectionPipeData_a(iCurrentSecInd, 22) < 1 Or sSectionPipeData_a(iCurrentSecInd, 22) > 4 Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "PIPE SIZE INPUT AS " & strSecPipeName_a(iCurrentSecInd, 1) & "CHECK INPUT DATA FILE COLUMN 5(E)"
+                        errorArray(errorcounter) = "PIPE SIZE INPUT AS " & strSecPipeName_a(iCurrentSecInd, 1) & "CHECK INPUT DATA FILE COLUMN 5(E)"
                     End If
                 End If
                 If sSectionPipeData_a(iCurrentSecInd, 22) < 1 Or sSectionPipeData_a(iCurrentSecInd, 22) > 4 Then
@@ -251,13 +251,13 @@ Partial Module Module1
                 If sSectionPipeData_a(iCurrentSecInd, 22) < 1 Or sSectionPipeData_a(iCurrentSecInd, 22) > 5 Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "(3) ERROR---PIPE SCHEDULE CODE IN SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " IS OUTSIDE ACCEPTABLE RANGE"
+                        errorArray(errorcounter) = "(3) ERROR---PIPE SCHEDULE CODE IN SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " IS OUTSIDE ACCEPTABLE RANGE"
                     End If
                 End If
                 If sSectionPipeData_a(iCurrentSecInd, 22) < 1 Or sSectionPipeData_a(iCurrentSecInd, 22) > 5 Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "PIPE SIZE INPUT AS " & strSecPipeName_a(iCurrentSecInd, 1) & "CHECK INPUT DATA FILE COLUMN 5(E)"
+                        errorArray(errorcounter) = "PIPE SIZE INPUT AS " & strSecPipeName_a(iCurrentSecInd, 1) & "CHECK INPUT DATA FILE COLUMN 5(E)"
                     End If
                 End If
                 If sSectionPipeData_a(iCurrentSecInd, 22) < 1 Or sSectionPipeData_a(iCurrentSecInd, 22) > 5 Then
@@ -270,18 +270,18 @@ Partial Module Module1
             If sSectionPipeData_a(iCurrentSecInd, 5) = 0 Then GoTo 2290
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(4) ERROR---PIPE DIAMETER CODE MUST BE >0 AND <=11 IN SEC" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2))
+                errorArray(errorcounter) = "(4) ERROR---PIPE DIAMETER CODE MUST BE >0 AND <=11 IN SEC" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2))
             End If
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "PIPE SIZE INPUT AS " & strSecPipeName_a(iCurrentSecInd, 1)
+                errorArray(errorcounter) = "PIPE SIZE INPUT AS " & strSecPipeName_a(iCurrentSecInd, 1)
             End If
             bFAT = True
             GoTo 2310
 2290:
             If bFixCode = False Then GoTo 2310
             errorcounter = errorcounter + 1
-            If errorcounter < 500 Then erroRarray(errorcounter) = "(5) ERROR--IF NOZZLE DIAMETER IS SPECIFIED ALL PIPE SIZES MUST BE SPECIFIED"
+            If errorcounter < 500 Then errorArray(errorcounter) = "(5) ERROR--IF NOZZLE DIAMETER IS SPECIFIED ALL PIPE SIZES MUST BE SPECIFIED"
             bFAT = True
             GoTo 2310
 2300:
@@ -302,7 +302,7 @@ Partial Module Module1
             If sSectionPipeData_a(iCurrentSecInd, 24) < 1 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = " PIPE SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
+                    errorArray(errorcounter) = " PIPE SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
                         Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " HAS MORE THAN ONE TEE"
                 End If
             End If
@@ -316,7 +316,7 @@ Partial Module Module1
                 bFAT = True
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "(7) SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
+                    errorArray(errorcounter) = "(7) SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
                         Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
                         "  HAS MORE THAN ONE SUPPLY CONNECTION"
                 End If
@@ -326,7 +326,7 @@ Partial Module Module1
             If iCurrentSecInd = 1 Then GoTo 2320
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(6) SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
+                errorArray(errorcounter) = "(6) SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
                     Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " HAS NO SUPPLY CONNECTION"
             End If
             bFAT = True
@@ -337,7 +337,7 @@ Partial Module Module1
         For iCurrentSecInd = 2 To iTotNumberOfSections
             If sSectionPipeData_a(iCurrentSecInd, 3) >= Math.Abs(sSectionPipeData_a(iCurrentSecInd, 4)) Then Continue For
             errorcounter = errorcounter + 1
-            If errorcounter < 500 Then erroRarray(errorcounter) = _
+            If errorcounter < 500 Then errorArray(errorcounter) = _
                 "(9) SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
                 " ELEVATION CHANGE GREATER THAN ACTUAL PIPE LENGTH"
             bFAT = True
@@ -347,7 +347,7 @@ Partial Module Module1
             If sSectionPipeData_a(iCurrentSecInd, 3) < 0 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Error SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
+                    errorArray(errorcounter) = "Error SECTION " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & _
                         Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " shows negative pipe length"
                 End If
                 bFAT = True
@@ -363,16 +363,16 @@ Partial Module Module1
             Next j
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(10) SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOWS TEE WITH NO MATCHING BRANCH"
+                errorArray(errorcounter) = "(10) SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOWS TEE WITH NO MATCHING BRANCH"
             End If
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(10) SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOWS TEE WITH NO MATCHING BRANCH"
+                errorArray(errorcounter) = "(10) SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOWS TEE WITH NO MATCHING BRANCH"
             End If
             If sSectionPipeData_a(iCurrentSecInd, 7) >= 1 And sSectionPipeData_a(iCurrentSecInd, 8) >= 1 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "(8) SECTION SHOWS MORE THAN ONE TEE"
+                    errorArray(errorcounter) = "(8) SECTION SHOWS MORE THAN ONE TEE"
                 End If
             End If
             GoTo FatalErrors
@@ -380,7 +380,7 @@ Partial Module Module1
             If sSectionPipeData_a(j, 8) = 1 Or sSectionPipeData_a(j, 7) = 1 Then GoTo 22321
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(11)  SEC " & Str(sSectionPipeData_a(j, 1)) & " - " & Str(sSectionPipeData_a(j, 2)) & " AND SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOW BRANCHING WITHOUT PROPER TEES"
+                errorArray(errorcounter) = "(11)  SEC " & Str(sSectionPipeData_a(j, 1)) & " - " & Str(sSectionPipeData_a(j, 2)) & " AND SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOW BRANCHING WITHOUT PROPER TEES"
             End If
             GoTo FatalErrors
 22321:
@@ -405,7 +405,7 @@ Partial Module Module1
                     bFAT = True
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "(12) SEC" & Str(sSectionPipeData_a(j, 1)) & " - " & Str(sSectionPipeData_a(j, 2)) & " AND SEC " & Str(sSectionPipeData_a(kk, 1)) & " - " & Str(sSectionPipeData_a(kk, 2)) & " DO NOT HAVE ENOUGH TEES SPECIFIED"
+                        errorArray(errorcounter) = "(12) SEC" & Str(sSectionPipeData_a(j, 1)) & " - " & Str(sSectionPipeData_a(j, 2)) & " AND SEC " & Str(sSectionPipeData_a(kk, 1)) & " - " & Str(sSectionPipeData_a(kk, 2)) & " DO NOT HAVE ENOUGH TEES SPECIFIED"
                     End If
                     GoTo 2330
 2321:
@@ -424,7 +424,7 @@ Partial Module Module1
                     k = 2
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " has more than two outlets."
+                        errorArray(errorcounter) = "Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " has more than two outlets."
                     End If
                     bFAT = True
 2330:
@@ -440,7 +440,7 @@ Partial Module Module1
             If sSectionPipeData_a(iCurrentSecInd, 1) < 301 Then GoTo 2336
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "(5A) ERROR--SEC" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
+                errorArray(errorcounter) = "(5A) ERROR--SEC" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
                     " SHOWS NOZZLE AS SECTION STARTING POINT"
             End If
             bFAT = True
@@ -450,7 +450,7 @@ Partial Module Module1
             If sSectionPipeData_a(iCurrentSecInd, 20) < 0 Or sSectionPipeData_a(iCurrentSecInd, 23) < 0 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "   ERROR--SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
+                    errorArray(errorcounter) = "   ERROR--SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
                         " SHOWS NEGATIVE VALUE FOR DIRT TRAP OR PRESSURE TAPS"
                 End If
                 bFAT = True
@@ -461,7 +461,7 @@ Partial Module Module1
                 If sSectionPipeData_a(iCurrentSecInd, 24) > iNumberCyl Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "  ERROR--SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
+                        errorArray(errorcounter) = "  ERROR--SEC " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
                             " SHOWS " & Str(sSectionPipeData_a(iCurrentSecInd, 24)) & _
                             "cylinders flowing in manifold.  Only " & Str(iNumberCyl) & _
                             " total cylinders are specified for the system."
@@ -478,7 +478,7 @@ Partial Module Module1
             Next iCurrentSecInd
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "  ERROR " & Str(iNumberCyl) & " cylinders shown in system. There is no manifold section showing all cylinders flowing."
+                errorArray(errorcounter) = "  ERROR " & Str(iNumberCyl) & " cylinders shown in system. There is no manifold section showing all cylinders flowing."
             End If
             bFAT = True
 2337:
@@ -488,7 +488,7 @@ Partial Module Module1
             Call UnBalancedCheck(nozzleno, errorcounter)
 
             If bBalancedTees = False And bRepeat = False And bResearchVersion = True Then
-                Array.Clear(erroRarray, 0, erroRarray.Length)
+                Array.Clear(errorArray, 0, errorArray.Length)
                 errorcounter = 0
             End If
 
@@ -500,21 +500,21 @@ Partial Module Module1
                     If sRepeatPercentInPipe > 0 Then
                         If errorcounter < 500 Then
                             errorcounter = errorcounter + 1
-                            erroRarray(errorcounter) = "Percent agent in pipe estimated at " & VB6.Format(Str(sRepeatPercentInPipe), "0.00%")
+                            errorArray(errorcounter) = "Percent agent in pipe estimated at " & VB6.Format(Str(sRepeatPercentInPipe), "0.00%")
                         End If
                     End If
                     errorcounter = errorcounter + 1
                     If errorcounter < 499 Then
-                        erroRarray(errorcounter) = "Attempt to calculate using traditional method has failed.  Pipe volume may be too large or pressure drop in system may be excessive."
+                        errorArray(errorcounter) = "Attempt to calculate using traditional method has failed.  Pipe volume may be too large or pressure drop in system may be excessive."
                     End If
                     If errorcounter < 500 Then
                         errorcounter = errorcounter + 1
-                        erroRarray(errorcounter) = "System is unbalanced.  Therefore extended method may not be used."
+                        errorArray(errorcounter) = "System is unbalanced.  Therefore extended method may not be used."
                     End If
                 Else
                     If errorcounter < 500 Then
                         errorcounter = errorcounter + 1
-                        erroRarray(errorcounter) = "WARNING: System is unbalanced.  Please attempt calculation using traditional method."
+                        errorArray(errorcounter) = "WARNING: System is unbalanced.  Please attempt calculation using traditional method."
                         bFAT = True
                     End If
                 End If
@@ -525,7 +525,7 @@ Partial Module Module1
 FatalErrors:
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
-            erroRarray(errorcounter) = "FATAL ERRORS IN INPUT DATA AS NOTED ABOVE.  PROGRAM TERMINATES."
+            errorArray(errorcounter) = "FATAL ERRORS IN INPUT DATA AS NOTED ABOVE.  PROGRAM TERMINATES."
         End If
         FileClose(fnumber)
         bFAT = True
@@ -541,14 +541,14 @@ StartCalc:
             If sFillDensity <= 0.2999999 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Fill density of " & Str(sFillDensity) & " kg/L is below 0.3 kg/L which is the minimum permitted fill density."
+                    errorArray(errorcounter) = "Fill density of " & Str(sFillDensity) & " kg/L is below 0.3 kg/L which is the minimum permitted fill density."
                 End If
                 bFAT = True
             End If
             If sFillDensity > 1.40001 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Fill density of " & Str(sFillDensity) & " kg/L is above 1.4 kg/L which is the maximum permitted fill density."
+                    errorArray(errorcounter) = "Fill density of " & Str(sFillDensity) & " kg/L is above 1.4 kg/L which is the maximum permitted fill density."
                 End If
                 bFAT = True
                 FileClose()
@@ -630,7 +630,7 @@ StartCalc:
                             If sSectionPipeData_a(kk, 24) >= 1 And sSectionPipeData_a(kk, 2) < 301 Then
                                 errorcounter = errorcounter + 1
                                 If errorcounter < 500 Then
-                                    erroRarray(errorcounter) = "ERROR--MANIFOLD SECTION MAY NOT FEED NOZZLE BRANCH DIRECTLY"
+                                    errorArray(errorcounter) = "ERROR--MANIFOLD SECTION MAY NOT FEED NOZZLE BRANCH DIRECTLY"
                                 End If
                                 bFAT = True
                                 Call ListErrors()
@@ -666,7 +666,7 @@ StartCalc:
                     If sSectionPipeData_a(iCurrentSecInd, 13) <= 0 Then
                         errorcounter = errorcounter + 1
                         If errorcounter < 500 Then
-                            erroRarray(errorcounter) = "SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOWS ZERO FLOW - CHECK DATA"
+                            errorArray(errorcounter) = "SECTION" & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " SHOWS ZERO FLOW - CHECK DATA"
                         End If
                         Call ListErrors()
                         bFAT = True
@@ -741,7 +741,7 @@ StartCalc:
                             Call UnBalancedCheck(nozzleno, errorcounter)
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "WARNING: Calculation fails.  Attempt to run in the Extended Pipe mode."
+                                errorArray(errorcounter) = "WARNING: Calculation fails.  Attempt to run in the Extended Pipe mode."
                             End If
                             If bAutomatic = True Then
                                 bRepeat = True
@@ -753,9 +753,9 @@ StartCalc:
                         Else
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "WARNING  Fixed pipe system calculation fails"
+                                errorArray(errorcounter) = "WARNING  Fixed pipe system calculation fails"
                                 errorcounter = errorcounter + 1
-                                erroRarray(errorcounter) = "This generally occurs if pipe system is too long, pipe sizes too small or orifice sizes too large."
+                                errorArray(errorcounter) = "This generally occurs if pipe system is too long, pipe sizes too small or orifice sizes too large."
                             End If
                         End If
                         bFAT = True
@@ -803,7 +803,7 @@ TeeNext:
                         If kTee = iLastBranch + 1 Then
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "10a ERROR--SECTION" + sSectionPipeData_a(I1, 1) + "-" + sSectionPipeData_a(I1, 2) + " SHOWS TEE BUT NOT MATCHING BRANCH"
+                                errorArray(errorcounter) = "10a ERROR--SECTION" + sSectionPipeData_a(I1, 1) + "-" + sSectionPipeData_a(I1, 2) + " SHOWS TEE BUT NOT MATCHING BRANCH"
                             End If
                             bFAT = False
                             Call ListErrors()
@@ -858,7 +858,7 @@ TeeCheck:
                         If PSBAR <= 0 Then
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "Pressure falls below minimum.  Pipe network too long or flow rates too high."
+                                errorArray(errorcounter) = "Pressure falls below minimum.  Pipe network too long or flow rates too high."
                             End If
                             bFAT = True
                             Call ListErrors()
@@ -869,12 +869,12 @@ TeeCheck:
                         If bExtendedPipe And Not SVAP Then
                             If I1 = 1 Then
                                 N = CInt(WPP)
-                                TPS = TpIPE - 10
-                                If TPS < TpIPE Then
+                                TPS = TPipe - 10
+                                If TPS < TPipe Then
                                     If TPS < 0 Then TPS = 0
                                     sSectionPipeData_a(I1, 18) = sSectionPipeData_a(I1, 18) + iVaporMultiplier * _
                                         (VELOCITYOFSOUND * BB * 0.11 * sPipeParameter_a(ORI, 2) * _
-                                        (TpIPE - TPS) / MINF)
+                                        (TPipe - TPS) / MINF)
                                 Else
                                     sSectionPipeData_a(I1, 18) = 0
                                 End If
@@ -886,12 +886,12 @@ TeeCheck:
                                 sSectionPipeData_a(I1, 3) / 144
                             If WP < PSTOP Then
                                 SVAP = False
-                                TPS = TpIPE - 10
-                                If TPS < TpIPE Then
+                                TPS = TPipe - 10
+                                If TPS < TPipe Then
                                     If TPS < 0 Then TPS = 0
                                     sSectionPipeData_a(I1, 18) = sSectionPipeData_a(I1, 18) + _
                                         iVaporMultiplier * (VELOCITYOFSOUND * BB * 0.11 * _
-                                        sPipeParameter_a(ORI, 2) * (TpIPE - TPS) / MINF)
+                                        sPipeParameter_a(ORI, 2) * (TPipe - TPS) / MINF)
                                 Else
                                     sSectionPipeData_a(I1, 18) = 0
                                 End If
@@ -951,15 +951,15 @@ TeeCheck:
                             Case Is < 0
                                 GoTo 4160
                         End Select
-                        TPS = TpIPE - 10
-                        If TPS < TpIPE Then
+                        TPS = TPipe - 10
+                        If TPS < TPipe Then
                             If TPS < 0 Then TPS = 0
                             ' Column 18 accumulates a per-section quantity that is later divided
                             ' by flow to give the section time in column 26. After the march,
                             ' column 18 is reused for discharged mass.
                             sSectionPipeData_a(I1, 18) = sSectionPipeData_a(I1, 18) + iVaporMultiplier * _
                                 (VELOCITYOFSOUND * BB * 0.11 * sPipeParameter_a(ORI, 2) * _
-                                (TpIPE - TPS) / MINF)
+                                (TPipe - TPS) / MINF)
                         Else
                             sSectionPipeData_a(I1, 18) = 0
                         End If
@@ -1010,11 +1010,11 @@ TeeCheck:
                             If IPPMAX = 1 Then
                                 errorcounter = errorcounter + 1
                                 If errorcounter < 500 Then
-                                    erroRarray(errorcounter) = "Fixed pipe system calculation fails on first iteration"
+                                    errorArray(errorcounter) = "Fixed pipe system calculation fails on first iteration"
                                 End If
                                 errorcounter = errorcounter + 1
                                 If errorcounter < 500 Then
-                                    erroRarray(errorcounter) = "This geneally occurs if pipe system is too long, pipe sizes too small or orifice sizes too large."
+                                    errorArray(errorcounter) = "This geneally occurs if pipe system is too long, pipe sizes too small or orifice sizes too large."
                                 End If
                                 bFAT = True
                                 GoTo 7200
@@ -1068,16 +1068,16 @@ TeeCheck:
                                 If errorcounter < 500 Then
                                     ' Bar gauge from psia: 0.0689 * (N - 15). For 120 psia that is
                                     ' 7.2 bar.
-                                    erroRarray(errorcounter) = "WARNING Pressure in Section " & Str(sSectionPipeData_a(I1, 1)) & "-" & Str(sSectionPipeData_a(I1, 2)) & _
+                                    errorArray(errorcounter) = "WARNING Pressure in Section " & Str(sSectionPipeData_a(I1, 1)) & "-" & Str(sSectionPipeData_a(I1, 2)) & _
                                         " drops below " & Str(0.0689 * (N - 15)) & "  bar"
                                 End If
                                 errorcounter = errorcounter + 1
-                                If errorcounter < 500 Then erroRarray(errorcounter) = "Flow rate in section is " & VB6.Format(Str(0.4535924 * sSectionPipeData_a(I1, 13)), "0.0") & " kgs/sec."
+                                If errorcounter < 500 Then errorArray(errorcounter) = "Flow rate in section is " & VB6.Format(Str(0.4535924 * sSectionPipeData_a(I1, 13)), "0.0") & " kgs/sec."
                             End If
                             If N <= iPminimum + 1 And bUnitsEng = True Then
                                 errorcounter = errorcounter + 1
                                 If errorcounter < 500 Then
-                                    erroRarray(errorcounter) = "WARNING PRESSURE IN SEC" & Str(sSectionPipeData_a(I1, 1)) & "-" & Str(sSectionPipeData_a(I1, 2)) & _
+                                    errorArray(errorcounter) = "WARNING PRESSURE IN SEC" & Str(sSectionPipeData_a(I1, 1)) & "-" & Str(sSectionPipeData_a(I1, 2)) & _
                                         " DROPS BELOW " & Str(N - 1) & " PSIA"
                                 End If
                             End If
@@ -1086,24 +1086,24 @@ TeeCheck:
                                     If bExtendedPipe = True Then
                                         errorcounter = errorcounter + 1
                                         If errorcounter < 500 Then
-                                            erroRarray(errorcounter) = "Extended method used"
+                                            errorArray(errorcounter) = "Extended method used"
                                         End If
                                     Else
                                         errorcounter = errorcounter + 1
                                         If errorcounter < 500 Then
-                                            erroRarray(errorcounter) = "Traditional method used"
+                                            errorArray(errorcounter) = "Traditional method used"
                                         End If
                                     End If
                                 End If
                                 If sSectionPipeData_a(I1, 5) < 100 Then
                                     errorcounter = errorcounter + 1
                                     If errorcounter < 500 Then
-                                        erroRarray(errorcounter) = "PIPE SIZE IS MAXIMUM FOR FLOW RATE.  CHECK FOR EXCESSIVE PIPE LENGTHS OR FLOW RATES"
+                                        errorArray(errorcounter) = "PIPE SIZE IS MAXIMUM FOR FLOW RATE.  CHECK FOR EXCESSIVE PIPE LENGTHS OR FLOW RATES"
                                     End If
                                 Else
                                     errorcounter = errorcounter + 1
                                     If errorcounter < 500 Then
-                                        erroRarray(errorcounter) = "CHECK FOR FIXED PIPE SIZES, EXCESSIVE PIPE LENGTHS OR FLOW RATES"
+                                        errorArray(errorcounter) = "CHECK FOR FIXED PIPE SIZES, EXCESSIVE PIPE LENGTHS OR FLOW RATES"
                                     End If
                                 End If
                                 bFAT = True
@@ -1241,11 +1241,11 @@ TeeCheck:
                             CCC = VOLUMEbeforeTEE / (iNumberCyl * sWeightInCyl)
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "Percent in pipe estimated at " & VB6.Format(Str(CCC), "0.0%")
+                                errorArray(errorcounter) = "Percent in pipe estimated at " & VB6.Format(Str(CCC), "0.0%")
                             End If
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "System must be calculated using Extended Reach method."
+                                errorArray(errorcounter) = "System must be calculated using Extended Reach method."
                             End If
                             bFAT = True
                             If bAutomatic = True Then
@@ -1276,7 +1276,7 @@ TeeCheck:
                             If ITER > 6 Then
                                 errorcounter = errorcounter + 1
                                 If errorcounter < 500 Then
-                                    erroRarray(errorcounter) = "System pressures are not converging.  Attempt calculation using Extended Reach method."
+                                    errorArray(errorcounter) = "System pressures are not converging.  Attempt calculation using Extended Reach method."
                                 End If
                                 bFAT = True
                                 If bAutomatic = True Then
@@ -1438,10 +1438,10 @@ TeeCheck:
                     If iTPNO >= 1000 Or IPPMAX >= MAXI Then
                         errorcounter = errorcounter + 1
                         If errorcounter < 500 Then
-                            erroRarray(errorcounter) = "CALCULATION OF FIXED PIPE AND FIXED NOZZLE SYSTEM FAILS"
+                            errorArray(errorcounter) = "CALCULATION OF FIXED PIPE AND FIXED NOZZLE SYSTEM FAILS"
                         End If
                         errorcounter = errorcounter + 1
-                        If errorcounter < 500 Then erroRarray(errorcounter) = "PIPING SYSTEM IS TOO LONG, PIPE SIZES TOO SMALL OR NOZZLE SIZES TOO LARGE  REDESIGN SYSTEM   -  FURTHER CALCULATION USING THIS DATA WILL NOT PRODUCE AN ACCEPTABLE ANSWER"
+                        If errorcounter < 500 Then errorArray(errorcounter) = "PIPING SYSTEM IS TOO LONG, PIPE SIZES TOO SMALL OR NOZZLE SIZES TOO LARGE  REDESIGN SYSTEM   -  FURTHER CALCULATION USING THIS DATA WILL NOT PRODUCE AN ACCEPTABLE ANSWER"
                         If bResearchVersion = True Then
                             bResultsExist = True
                         End If
@@ -1465,10 +1465,10 @@ PexCalc:
                             If PEX > CONVERGE Then
                                 errorcounter = errorcounter + 1
                                 If errorcounter < 500 Then
-                                    erroRarray(errorcounter) = "Flow for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " fails to converge within " & VB6.Format(Str(CONVERGE), "###.#%") & " Convergence to " & VB6.Format(PEX, "##.##%")
+                                    errorArray(errorcounter) = "Flow for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " fails to converge within " & VB6.Format(Str(CONVERGE), "###.#%") & " Convergence to " & VB6.Format(PEX, "##.##%")
                                 End If
                                 errorcounter = errorcounter + 1
-                                If errorcounter < 500 Then erroRarray(errorcounter) = "Flow rate calculated " & Str(PPS * 60) & " Flow rate theoretical " & Str(Prom * 60) & " at " & Str(N) & " psia"
+                                If errorcounter < 500 Then errorArray(errorcounter) = "Flow rate calculated " & Str(PPS * 60) & " Flow rate theoretical " & Str(Prom * 60) & " at " & Str(N) & " psia"
                             End If
                             bFAT = True
                         Next iCurrentSecInd
@@ -1504,7 +1504,7 @@ PexCalc:
                                 If sSectionPipeData_a(L, 24) >= 1 And sSectionPipeData_a(iCurrentSecInd, 2) < 301 Then
                                     errorcounter = errorcounter + 1
                                     If errorcounter < 500 Then
-                                        erroRarray(errorcounter) = "14a ERROR--MANIFOLD SECTION MAY NOT FEED NOZZLE BRANCH DIRECTLY"
+                                        errorArray(errorcounter) = "14a ERROR--MANIFOLD SECTION MAY NOT FEED NOZZLE BRANCH DIRECTLY"
                                     End If
                                     bFAT = True
                                     Call ListErrors()
@@ -1699,7 +1699,7 @@ PexCalc:
                     TPS = TY - TZ
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "WARNING: Difference in liquid arrival time is " & VB6.Format(Str(TPS), "0.00") & " sec. The limit time is 0.7 seconds."
+                        errorArray(errorcounter) = "WARNING: Difference in liquid arrival time is " & VB6.Format(Str(TPS), "0.00") & " sec. The limit time is 0.7 seconds."
                     End If
                     bFAT = True
                 End If
@@ -1746,13 +1746,13 @@ PexCalc:
                 If TX > iNumberCyl * sWeightInCyl * sFF Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "CYLINDERS RUN OUT OF LIQUID NOVEC 1230 SUPPLY BEFORE"
+                        errorArray(errorcounter) = "CYLINDERS RUN OUT OF LIQUID NOVEC 1230 SUPPLY BEFORE"
                     End If
                 End If
                 If TX > iNumberCyl * sWeightInCyl * sFF Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "            ALL NOZZLES BEGIN DISCHARGING LIQUID"
+                        errorArray(errorcounter) = "            ALL NOZZLES BEGIN DISCHARGING LIQUID"
                     End If
                 End If
                 TTO = iNumberCyl * sWeightInCyl - TX
@@ -1792,7 +1792,7 @@ BalanceCheck:
                         WEIGHTFLOW = sWeightInCyl * iNumberCyl / TOREQ
                         If WEIGHTFLOW < 0.9999 Then
                             errorcounter = errorcounter + 1
-                            If errorcounter < 500 Then erroRarray(errorcounter) = "Insufficient agent in storage to produce requested amount discharged per nozzle."
+                            If errorcounter < 500 Then errorArray(errorcounter) = "Insufficient agent in storage to produce requested amount discharged per nozzle."
                             bFAT = True
                             bResultsExist = True
                             GoTo DeadVolumeCheck
@@ -1981,13 +1981,13 @@ TimeCheck:
         Loop
 
         errorcounter = errorcounter + 1
-        If errorcounter < 500 Then erroRarray(errorcounter) = "Pipe Volume is " & Str(VolumeTemp) & " cubic feet  " & Str(VolumeTemp / 0.03531467) & " L"
+        If errorcounter < 500 Then errorArray(errorcounter) = "Pipe Volume is " & Str(VolumeTemp) & " cubic feet  " & Str(VolumeTemp / 0.03531467) & " L"
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
             If bUnitsEng = False Then
-                erroRarray(errorcounter) = "Dead Volume is " & VB6.Format(Str(sDeadVolume / 0.03531467), "0.0") & " Liters"
+                errorArray(errorcounter) = "Dead Volume is " & VB6.Format(Str(sDeadVolume / 0.03531467), "0.0") & " Liters"
             Else
-                erroRarray(errorcounter) = "Dead Volume is " & Str(sDeadVolume) & " cubic feet"
+                errorArray(errorcounter) = "Dead Volume is " & Str(sDeadVolume) & " cubic feet"
             End If
         End If
 
@@ -1999,11 +1999,11 @@ DeadVolumeCheck:
                 Case Is > 0.12!
                     bFAT = True
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Dead Volume is " & VB6.Format(Str(TPS * 100), "0.0") & "% of the total cylinder volume.  This is above the 12% maximum."
+                    If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Dead Volume is " & VB6.Format(Str(TPS * 100), "0.0") & "% of the total cylinder volume.  This is above the 12% maximum."
             End Select
         End If
         errorcounter = errorcounter + 1
-        If errorcounter < 500 Then erroRarray(errorcounter) = "Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe."
+        If errorcounter < 500 Then errorArray(errorcounter) = "Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe."
         TPS = p8 * 100
 
         ' Limits on agent in pipe: extended at least 75%, traditional at most 80%, either at most
@@ -2013,29 +2013,29 @@ DeadVolumeCheck:
                 If bExtendedPipe = True Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 499 Then
-                        erroRarray(errorcounter) = "WARNING: Extended Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Lower limit is 75%."
+                        errorArray(errorcounter) = "WARNING: Extended Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Lower limit is 75%."
                         errorcounter = errorcounter + 1
-                        erroRarray(errorcounter) = "  Attempt to recalculate system specifying traditional method."
+                        errorArray(errorcounter) = "  Attempt to recalculate system specifying traditional method."
                     End If
                     bFAT = True
                 End If
             Case Is > 400
                 errorcounter = errorcounter + 1
-                If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Pipe contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Limit is 400%."
+                If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Pipe contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Limit is 400%."
                 bFAT = True
             Case Is > 80
                 If bExtendedPipe = False Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 499 Then
-                        erroRarray(errorcounter) = "WARNING: Traditional Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Upper limit is 80%."
+                        errorArray(errorcounter) = "WARNING: Traditional Pipe System contains " & VB6.Format(Str(p8), "0.0%") & " agent in pipe.  Upper limit is 80%."
                     End If
                     If bExtendedPipe = False Then
                         Call UnBalancedCheck(nozzleno, errorcounter)
                         errorcounter = errorcounter + 1
                         If bBalancedTees = False Then
-                            erroRarray(errorcounter) = "  Balance pipe network and Attempt to recalculate system specifying extended pipe method."
+                            errorArray(errorcounter) = "  Balance pipe network and Attempt to recalculate system specifying extended pipe method."
                         Else
-                            erroRarray(errorcounter) = "  Attempt to recalculate system specifying extended pipe method."
+                            errorArray(errorcounter) = "  Attempt to recalculate system specifying extended pipe method."
                         End If
                     End If
                     bFAT = True
@@ -2049,7 +2049,7 @@ DeadVolumeCheck:
                 If bBalancedTees = False Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "WARNING Unbalanced system is not permitted when percent agent is pipe is greater than 80%."
+                        errorArray(errorcounter) = "WARNING Unbalanced system is not permitted when percent agent is pipe is greater than 80%."
                     End If
                     bFAT = True
                 End If
@@ -2065,13 +2065,13 @@ DeadVolumeCheck:
             Case Is < 5
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "WARNING: The shortest liquid discharge time is " & VB6.Format(Str(TPS), "0.00") & " sec. The minimum limit is 5 seconds."
+                    errorArray(errorcounter) = "WARNING: The shortest liquid discharge time is " & VB6.Format(Str(TPS), "0.00") & " sec. The minimum limit is 5 seconds."
                 End If
                 bFAT = True
             Case Is > 10.01!
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "WARNING: The longest liquid discharge time is " & VB6.Format(Str(TPS), "0.00") & " sec. The maximum limit is 10 seconds."
+                    errorArray(errorcounter) = "WARNING: The longest liquid discharge time is " & VB6.Format(Str(TPS), "0.00") & " sec. The maximum limit is 10 seconds."
                 End If
                 bFAT = True
         End Select
@@ -2083,19 +2083,19 @@ DeadVolumeCheck:
             WPPP = WPPP / nozzleno
             If errorcounter < 500 Then
                 errorcounter = errorcounter + 1
-                erroRarray(errorcounter) = "Average liquid discharge time for all nozzles is " & VB6.Format(Str(WPPP), "0.00") & " sec. "
+                errorArray(errorcounter) = "Average liquid discharge time for all nozzles is " & VB6.Format(Str(WPPP), "0.00") & " sec. "
             End If
             TPS = TY - TZ
             If TPS >= 0.7 Then
                 bFAT = True
                 If errorcounter < 500 Then
                     errorcounter = errorcounter + 1
-                    erroRarray(errorcounter) = "WARNING: Liquid discharge time imbalance is " & VB6.Format(Str(TPS), "0.00") & " sec. The maximum limit is 0.7 seconds."
+                    errorArray(errorcounter) = "WARNING: Liquid discharge time imbalance is " & VB6.Format(Str(TPS), "0.00") & " sec. The maximum limit is 0.7 seconds."
                 End If
             ElseIf bResearchVersion Then
                 If errorcounter < 500 Then
                     errorcounter = errorcounter + 1
-                    erroRarray(errorcounter) = "INFO: Liquid discharge time imbalance is " & VB6.Format(Str(TPS), "0.00") & " sec. The maximum limit is 0.7 seconds."
+                    errorArray(errorcounter) = "INFO: Liquid discharge time imbalance is " & VB6.Format(Str(TPS), "0.00") & " sec. The maximum limit is 0.7 seconds."
                 End If
             End If
         End If
@@ -2106,14 +2106,14 @@ DeadVolumeCheck:
             Case Is > 3.8!
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "WARNING: Longest liquid arrival time is " & VB6.Format(Str(TPS), "0.00") & " sec. The limit is 3.8 sec."
+                    errorArray(errorcounter) = "WARNING: Longest liquid arrival time is " & VB6.Format(Str(TPS), "0.00") & " sec. The limit is 3.8 sec."
                 End If
                 bFAT = True
             Case Else
                 If bResearchVersion Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "INFO: Longest liquid arrival time is " & VB6.Format(Str(TPS), "0.00") & " sec."
+                        errorArray(errorcounter) = "INFO: Longest liquid arrival time is " & VB6.Format(Str(TPS), "0.00") & " sec."
                     End If
                 End If
         End Select
@@ -2138,7 +2138,7 @@ DeadVolumeCheck:
             If NXR / PERFECTFLOW > 0.75 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "WARNING Flow velocity in Sec " & Str(sSectionPipeData_a(L, 1)) & " - " & Str(sSectionPipeData_a(L, 2)) & " is " & Str(NXR / PERFECTFLOW) & " times velocity of sound. Limit is 75% velocity of sound"
+                    errorArray(errorcounter) = "WARNING Flow velocity in Sec " & Str(sSectionPipeData_a(L, 1)) & " - " & Str(sSectionPipeData_a(L, 2)) & " is " & Str(NXR / PERFECTFLOW) & " times velocity of sound. Limit is 75% velocity of sound"
                 End If
                 bFAT = True
             ElseIf bResearchVersion Then
@@ -2152,7 +2152,7 @@ DeadVolumeCheck:
                 If 6.894757 * sSectionPipeData_a(iCurrentSecInd, 14) / 100 - 1 < 5 Then
                     bFAT = True
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Pressure at Nozzle: " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
+                    If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Pressure at Nozzle: " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & _
                         " is " & VB6.Format(Str(6.894757 * sSectionPipeData_a(iCurrentSecInd, 14) / 100 - 1), "0.00") & _
                         " bar is below permitted minumum of 5 bar "
                 End If
@@ -2174,11 +2174,11 @@ DeadVolumeCheck:
                     Case Is < 0.4!
                         bFAT = True
                         errorcounter = errorcounter + 1
-                        If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Nozzle Pressure/Reference Pressure Ratio at nozzle " & _
+                        If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Nozzle Pressure/Reference Pressure Ratio at nozzle " & _
                             Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is " & VB6.Format(Str(PS1 * 100), "0.0") & "%. "
                         errorcounter = errorcounter + 1
                         If errorcounter < 500 Then
-                            erroRarray(errorcounter) = " The minimum limit is 40%."
+                            errorArray(errorcounter) = " The minimum limit is 40%."
                         End If
                 End Select
             End If
@@ -2198,14 +2198,14 @@ DeadVolumeCheck:
                         Case Is <= 0.45!
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "WARNING: Tee Pressure/Reference Pressure Ratio at section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) _
+                                errorArray(errorcounter) = "WARNING: Tee Pressure/Reference Pressure Ratio at section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) _
                                 & " is " & VB6.Format(Str(PS1 * 100), "0.0") & "%. The minimum limit is 45%."
                                 bFAT = True
                             End If
                         Case Is >= 0.93!
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
-                                erroRarray(errorcounter) = "WARNING: Tee Pressure/Reference Pressure Ratio at section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & _
+                                errorArray(errorcounter) = "WARNING: Tee Pressure/Reference Pressure Ratio at section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & _
                                 " is " & VB6.Format(Str(PS1 * 100), "0.0") & "%. The maximum limit is 93%."
                                 bFAT = True
                             End If
@@ -2232,7 +2232,7 @@ DeadVolumeCheck:
             Case Is > 32
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "WARNING: Pressure differential at nozzles is " & VB6.Format(Str(TPS), "0.00") & " bar is above permitted maximum of 32 bar "
+                    errorArray(errorcounter) = "WARNING: Pressure differential at nozzles is " & VB6.Format(Str(TPS), "0.00") & " bar is above permitted maximum of 32 bar "
                 End If
                 bFAT = True
         End Select
@@ -2246,7 +2246,7 @@ DeadVolumeCheck:
                 If bResearchVersion Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2))
+                        errorArray(errorcounter) = "Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2))
                     End If
                 End If
                 Select Case XXX
@@ -2254,13 +2254,13 @@ DeadVolumeCheck:
                         bFAT = True
                         errorcounter = errorcounter + 1
                         If errorcounter < 500 Then
-                            erroRarray(errorcounter) = "WARNING Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " Limit is 0.101 minimum"
+                            errorArray(errorcounter) = "WARNING Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " Limit is 0.101 minimum"
                         End If
                     Case Is > 0.785!
                         bFAT = True
                         errorcounter = errorcounter + 1
                         If errorcounter < 500 Then
-                            erroRarray(errorcounter) = "WARNING Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & "  Limit is 0.785 maximum"
+                            errorArray(errorcounter) = "WARNING Ratio of orifice area to feed pipe area is " & VB6.Format(Str(XXX), "0.000") & "  for nozzle " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & "  Limit is 0.785 maximum"
                         End If
                 End Select
             End If
@@ -2290,7 +2290,7 @@ DeadVolumeCheck:
             If bResearchVersion Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Flow in Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is " & VB6.Format(Str(sSectionPipeData_a(iCurrentSecInd, 34)), "###.000") & " times the minimum."
+                    errorArray(errorcounter) = "Flow in Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is " & VB6.Format(Str(sSectionPipeData_a(iCurrentSecInd, 34)), "###.000") & " times the minimum."
                 End If
             End If
             Select Case sSectionPipeData_a(iCurrentSecInd, 13)
@@ -2300,14 +2300,14 @@ DeadVolumeCheck:
                     End If
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "WARNING: Flow in Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is below permitted minumum " & VB6.Format(Str(V), "###.00") & " " & strQuantityUnit & "/sec"
+                        errorArray(errorcounter) = "WARNING: Flow in Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is below permitted minumum " & VB6.Format(Str(V), "###.00") & " " & strQuantityUnit & "/sec"
                     End If
                     bFAT = True
                 Case Is > CSng(6.7 * V)
                     If bUnitsEng = False Then V = 0.4535924 * V
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "WARNING: Flow in Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is above permitted maximum " & VB6.Format(Str(V * 6.7), "###.00") & " " & strQuantityUnit & "/sec"
+                        errorArray(errorcounter) = "WARNING: Flow in Section " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " - " & Str(sSectionPipeData_a(iCurrentSecInd, 2)) & " is above permitted maximum " & VB6.Format(Str(V * 6.7), "###.00") & " " & strQuantityUnit & "/sec"
                     End If
                     bFAT = True
             End Select
@@ -2315,7 +2315,7 @@ DeadVolumeCheck:
         If bExtendedPipe = True Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = RECOMMEND
+                errorArray(errorcounter) = RECOMMEND
             End If
             For iCurrentSecInd = 1 To iTotNumberOfSections
                 If sSectionPipeData_a(iCurrentSecInd, 24) = 0 Then
@@ -2332,7 +2332,7 @@ FirstTeeFound:
             If ELEVCODE >= I1 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "WARNING: Invalid Pressure Predictions!!! Liquid NOVEC Nitrogen interface must occur prior to first tee split."
+                    errorArray(errorcounter) = "WARNING: Invalid Pressure Predictions!!! Liquid NOVEC Nitrogen interface must occur prior to first tee split."
                     bFAT = True
                 End If
             End If
@@ -2341,33 +2341,33 @@ AfterTeeCheck:
         If OVERWRITEFLAG = True Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "Nozzle codes are fixed.  Convergance of the iteration of nozzle flow rate and pressure is " & VB6.Format(Str(CONVERGE), "##.#%")
+                errorArray(errorcounter) = "Nozzle codes are fixed.  Convergance of the iteration of nozzle flow rate and pressure is " & VB6.Format(Str(CONVERGE), "##.#%")
             End If
         End If
         If bExtendedPipe = True Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "Pressure based on extended pipeline method."
+                errorArray(errorcounter) = "Pressure based on extended pipeline method."
             End If
             If bResearchVersion = True Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Omega is " & VB6.Format(Str(GASTEM), "0.00")
+                    errorArray(errorcounter) = "Omega is " & VB6.Format(Str(GASTEM), "0.00")
                 End If
                 ' In the research version a Gamma below 1 with more than 100% agent in pipe ends
                 ' the report early. It still marks results as existing.
                 If CONV < 1 And p8 > 1 Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "CAUTION" & VB6.Format(Str(CONV), "0.00") & " is Gamma value. Unpredicatable intermittent slug flow is likely."
+                        errorArray(errorcounter) = "CAUTION" & VB6.Format(Str(CONV), "0.00") & " is Gamma value. Unpredicatable intermittent slug flow is likely."
                     End If
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = VB6.Format(Str(CONV), "0.00") & " is Gamma value.  Gamma must be between 1.0 and 1.4 for valid calculation."
+                        errorArray(errorcounter) = VB6.Format(Str(CONV), "0.00") & " is Gamma value.  Gamma must be between 1.0 and 1.4 for valid calculation."
                     End If
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = "Calculation performed on " & Today & " " & TimeOfDay
+                        errorArray(errorcounter) = "Calculation performed on " & Today & " " & TimeOfDay
                     End If
                     bResultsExist = True
                     FileClose()
@@ -2376,19 +2376,19 @@ AfterTeeCheck:
                 End If
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = VB6.Format(Str(CONV), "0.00") & " is Gamma value."
+                    errorArray(errorcounter) = VB6.Format(Str(CONV), "0.00") & " is Gamma value."
                 End If
             End If
         Else
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "Pressure based on traditional reference pressure vs percent agent in pipe."
+                errorArray(errorcounter) = "Pressure based on traditional reference pressure vs percent agent in pipe."
             End If
         End If
 
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
-            erroRarray(errorcounter) = "Calculation performed on " & Today & " " & TimeOfDay
+            errorArray(errorcounter) = "Calculation performed on " & Today & " " & TimeOfDay
         End If
         bResultsExist = True
         FileClose()
@@ -2396,15 +2396,15 @@ FinishCalc:
         If bFAT = True Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "ERRORS in Calculation results performed on " & Today & " " & TimeOfDay
+                errorArray(errorcounter) = "ERRORS in Calculation results performed on " & Today & " " & TimeOfDay
             End If
         End If
-        ' Slot 0 of erroRarray carries the summary line only when results exist.
+        ' Slot 0 of errorArray carries the summary line only when results exist.
         If bResultsExist = True Then
             If bFAT = True Then
-                erroRarray(0) = "Errors in calculation results"
+                errorArray(0) = "Errors in calculation results"
             Else
-                erroRarray(0) = "Hydraulic calculation was successful."
+                errorArray(0) = "Hydraulic calculation was successful."
             End If
         End If
         ' Converts back for display. Pressures go from psia to bar gauge, masses and flows to kg,
@@ -2426,7 +2426,7 @@ FinishCalc:
                     sSectionPipeData_a(iCurrentSecInd, 10) = sSectionPipeData_a(iCurrentSecInd, 10) * 0.4535924
                 End If
             Next iCurrentSecInd
-            TpIPE = (TpIPE - 32) / 1.8
+            TPipe = (TPipe - 32) / 1.8
             iPminimum = CShort(iPminimum * 6.894757)
         End If
 
@@ -2440,36 +2440,36 @@ ErrorHandler:
         If Err.Number = 6 And Erl() = 4126 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "ERROR: Fixed pipe system calculation fails on first iteration"
+                errorArray(errorcounter) = "ERROR: Fixed pipe system calculation fails on first iteration"
             End If
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = "This geneally occurs if pipe system is too long, pipe sizes too small or orifice sizes too large."
+                errorArray(errorcounter) = "This geneally occurs if pipe system is too long, pipe sizes too small or orifice sizes too large."
             End If
             bFAT = True
         ElseIf Erl() = 2390 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = ErrorToString() & "16 FLOW PROGRAM DATA FILES NOT FOUND  - Reinstall program."
+                errorArray(errorcounter) = ErrorToString() & "16 FLOW PROGRAM DATA FILES NOT FOUND  - Reinstall program."
             End If
             bFAT = True
         ElseIf Erl() = 2154 Then
             errorcounter = errorcounter + 1
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = ErrorToString() & "15 FLOW PROGRAM DATA FILE Pipe.flo NOT FOUND  -- FATAL ERROR"
+                errorArray(errorcounter) = ErrorToString() & "15 FLOW PROGRAM DATA FILE Pipe.flo NOT FOUND  -- FATAL ERROR"
             End If
             bFAT = True
         ElseIf Err.Number = 6 And Erl() = 7000 Then
             If bAutoBal = False Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Flow calculation resulted in very low flow rates or very short discharge times beyond the capability of the computer.  Please check flow rate and quantity of NOVEC 1230 for each nozzle."
+                    errorArray(errorcounter) = "Flow calculation resulted in very low flow rates or very short discharge times beyond the capability of the computer.  Please check flow rate and quantity of NOVEC 1230 for each nozzle."
                 End If
             End If
             If bAutoBal = True Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Flow calculation resulted in very low flow rates or very short discharge times beyond the capability of the computer.  If AutoBalance feature is ON, turn AutoBalance OFF and attempt to calculate."
+                    errorArray(errorcounter) = "Flow calculation resulted in very low flow rates or very short discharge times beyond the capability of the computer.  If AutoBalance feature is ON, turn AutoBalance OFF and attempt to calculate."
                 End If
             End If
             bFAT = True
@@ -2477,13 +2477,13 @@ ErrorHandler:
             errorcounter = errorcounter + 1
             bFAT = True
             If errorcounter < 500 Then
-                erroRarray(errorcounter) = ErrorToString() & " " & Str(Err.Number)
+                errorArray(errorcounter) = ErrorToString() & " " & Str(Err.Number)
                 bFAT = True
             End If
             If Err.Number = 6 Then
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = " ERROR: " & ErrorToString() & "  Error Number " & Str(Err.Number) _
+                    errorArray(errorcounter) = " ERROR: " & ErrorToString() & "  Error Number " & Str(Err.Number) _
                         & " Contact Manufacturer to assist in troubleshooting"
                 End If
                 bFAT = True
@@ -2494,7 +2494,7 @@ ErrorHandler:
                 If Err.Number = 9 Or Err.Number = 11 Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then
-                        erroRarray(errorcounter) = " ERROR: " & ErrorToString() & "  Error Number " & Str(Err.Number) _
+                        errorArray(errorcounter) = " ERROR: " & ErrorToString() & "  Error Number " & Str(Err.Number) _
                             & " Contact Manufacturer to assist in troubleshooting"
                     End If
                     bFAT = True
@@ -2503,7 +2503,7 @@ ErrorHandler:
                 End If
                 errorcounter = errorcounter + 1
                 If errorcounter < 500 Then
-                    erroRarray(errorcounter) = "Calculation aborted by user."
+                    errorArray(errorcounter) = "Calculation aborted by user."
                 End If
                 bFAT = True
                 If OVERWRITEFLAG = True Then

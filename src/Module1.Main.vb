@@ -135,11 +135,11 @@ Partial Module Module1
         'rewrite error array
         Call ListErrors()
         ' Do...Loop Until runs at least once and reads indices 0 through errorcounter inclusive,
-        ' so erroRarray must hold at least errorcounter + 1 entries.
+        ' so errorArray must hold at least errorcounter + 1 entries.
         iValve = 0
         Do
-            If Not erroRarray(iValve) = "" Then
-                WriteLine(iFilePass, erroRarray(iValve))
+            If Not errorArray(iValve) = "" Then
+                WriteLine(iFilePass, errorArray(iValve))
             End If
             iValve = iValve + 1
         Loop Until iValve > errorcounter
@@ -192,8 +192,8 @@ Start:
             FileOpen(iFilePass, "ResultsOut.tmp", OpenMode.Append)
             iValve = 0
             Do
-                If Not erroRarray(iValve) = "" Then
-                    WriteLine(iFilePass, erroRarray(iValve))
+                If Not errorArray(iValve) = "" Then
+                    WriteLine(iFilePass, errorArray(iValve))
                 End If
                 iValve = iValve + 1
             Loop Until iValve > errorcounter
@@ -238,7 +238,7 @@ Stop1:
         Input(iFileIn, sWeightInCyl)
         Input(iFileIn, sCylinderVolume)
         Input(iFileIn, sFillDensity)
-        Input(iFileIn, TpIPE)
+        Input(iFileIn, TPipe)
         Input(iFileIn, sDeadVolume)
         Input(iFileIn, sTimeDischarge)
         Input(iFileIn, iTotNumberOfSections)
@@ -269,7 +269,7 @@ Stop1:
 erInputFile:
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
-            erroRarray(errorcounter) = " Error reading input data file DataIn.tmp: " & ErrorToString()
+            errorArray(errorcounter) = " Error reading input data file DataIn.tmp: " & ErrorToString()
         End If
         bFAT = True
         FileClose(iFileIn)
@@ -281,8 +281,8 @@ erInputFile:
         bResultsExist = False
         ' This only clears contents; the arrays must already be allocated. An error jumps to the
         ' handler, which skips every remaining step.
-        Array.Clear(erroRarray, 0, erroRarray.Length)
-        errorcounter = 0 'Initialise the counter that points to the first index in erroRarray
+        Array.Clear(errorArray, 0, errorArray.Length)
+        errorcounter = 0 'Initialise the counter that points to the first index in errorArray
         ' Reset to one section, not zero.
         iTotNumberOfSections = 1
 
@@ -295,7 +295,7 @@ erInputFile:
 ErClearArrayHand:
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
-            erroRarray(errorcounter) = " Error in clear array module"
+            errorArray(errorcounter) = " Error in clear array module"
             bFAT = True
         End If
     End Sub
@@ -348,7 +348,7 @@ ErClearArrayHand:
                             If Math.Abs(nstest) > 0.1# Then
                                 bBalancedTees = False
                                 errorcounter = errorcounter + 1
-                                If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Flow requested from nozzle " + Str(sSectionPipeData_a(iCurrentSecInd, 2)) + " varies by more than 10% from flow requested from Nozzle " + Str(sSectionPipeData_a(iSec1, 2))
+                                If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Flow requested from nozzle " + Str(sSectionPipeData_a(iCurrentSecInd, 2)) + " varies by more than 10% from flow requested from Nozzle " + Str(sSectionPipeData_a(iSec1, 2))
                             End If
                         End If
                     Next iSec1
@@ -435,15 +435,15 @@ ErClearArrayHand:
                     bBalancedTees = False
 
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Tee branches must have the same pipe size. Pipe sizes do not match from Node Point " + Str(sSectionPipeData_a(iCurrentSecInd, 1))
+                    If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Tee branches must have the same pipe size. Pipe sizes do not match from Node Point " + Str(sSectionPipeData_a(iCurrentSecInd, 1))
 
                     errorcounter = errorcounter + 1
                     ' The two detail lines are written only below 499, so they stay within the
                     ' same 500 cap.
                     If errorcounter < 499 Then
-                        erroRarray(errorcounter) = "Section " + Str(sSectionPipeData_a(iCurrentSecInd, 1)) + " - " + Str(sSectionPipeData_a(iCurrentSecInd, 2)) + " shows " + cStr1 + " inch diameter pipe."
+                        errorArray(errorcounter) = "Section " + Str(sSectionPipeData_a(iCurrentSecInd, 1)) + " - " + Str(sSectionPipeData_a(iCurrentSecInd, 2)) + " shows " + cStr1 + " inch diameter pipe."
                         errorcounter = errorcounter + 1
-                        erroRarray(errorcounter) = "Section " + Str(sSectionPipeData_a(iRelatedSec, 1)) + " - " + Str(sSectionPipeData_a(iRelatedSec, 2)) + " shows " + cStr2 + " inch diameter pipe."
+                        errorArray(errorcounter) = "Section " + Str(sSectionPipeData_a(iRelatedSec, 1)) + " - " + Str(sSectionPipeData_a(iRelatedSec, 2)) + " shows " + cStr2 + " inch diameter pipe."
                     End If
 
 
@@ -483,7 +483,7 @@ ErClearArrayHand:
                 Case Is > 0.1#
                     bBalancedTees = False
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Equivalent length imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is " + VB6.Format(Str(nstest * 100), "0.0") + "%."
+                    If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Equivalent length imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is " + VB6.Format(Str(nstest * 100), "0.0") + "%."
             End Select
 
 
@@ -500,7 +500,7 @@ ErClearArrayHand:
                     Case Is > 0.1#
                         bBalancedTees = False
                         errorcounter = errorcounter + 1
-                        If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Section length imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is " + VB6.Format(Str(nstest * 100), "0.0") + "%."
+                        If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Section length imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is " + VB6.Format(Str(nstest * 100), "0.0") + "%."
                 End Select
             End If
 
@@ -520,7 +520,7 @@ ErClearArrayHand:
                         Case Is > 0.1#
                             bBalancedTees = False
                             errorcounter = errorcounter + 1
-                            If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Section elevation imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is greater than 10%."
+                            If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Section elevation imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is greater than 10%."
                     End Select
                 Else
                     nstest = Math.Abs(sSectionPipeData_a(iCurrentSecInd, 4) - sSectionPipeData_a(iRelatedSec, 4))
@@ -528,7 +528,7 @@ ErClearArrayHand:
                         Case Is > 0.10# * 3.28083
                             bBalancedTees = False
                             errorcounter = errorcounter + 1
-                            If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Section elevation imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is greater than 10%."
+                            If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Section elevation imbalance at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is greater than 10%."
                     End Select
 
                 End If
@@ -540,7 +540,7 @@ nextSec:
                 Case Is > 1 'SIDE of THRU TEE'S are not permitted in a balanced network
                     bBalancedTees = False
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING: Side Thru Tee at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is not permitted in balanced pipe network."
+                    If errorcounter < 500 Then errorArray(errorcounter) = "WARNING: Side Thru Tee at Node Point " & Str(sSectionPipeData_a(iCurrentSecInd, 1)) & " is not permitted in balanced pipe network."
 
             End Select
 
@@ -565,9 +565,9 @@ UnbalancHaveHand:
 
         errorcounter = errorcounter + 1
         If errorcounter < 500 Then
-            erroRarray(errorcounter) = "WARNING: " + ErrorToString() + " " + Str(Err.Number) + " in unbalanced system check."
+            errorArray(errorcounter) = "WARNING: " + ErrorToString() + " " + Str(Err.Number) + " in unbalanced system check."
             errorcounter = errorcounter + 1
-            erroRarray(errorcounter) = " Please provide copy of data input file to manufacturer for troubleshooting."
+            errorArray(errorcounter) = " Please provide copy of data input file to manufacturer for troubleshooting."
         End If
         bFAT = True
         Resume Next

@@ -81,14 +81,14 @@ Partial Module Module1
     '	 MODULE5 ROUTINES
 
     Public Sub PIPEVOLUME()
-        Dim J1inDex, ips1 As Short
-        For J1inDex = 1 To iTotNumberOfSections
+        Dim J1Index, ips1 As Short
+        For J1Index = 1 To iTotNumberOfSections
             'COMPUTE PRECISE VOLUME IN PIPE
-            FindPS1(J1inDex, ips1)
+            FindPS1(J1Index, ips1)
             ' 0.7853982 is pi/4, so this is bore area times length; dividing by 144 turns square
             ' inches into square feet. Example: diameter 1.049 and length 10 give 0.0600. Sections
             ' with length 900 or column 11 of 9999 keep their previous column 15.
-            If Not sSectionPipeData_a(J1inDex, 3) = 900 And Not sSectionPipeData_a(J1inDex, 11) = 9999 Then sSectionPipeData_a(J1inDex, 15) = 0.7853982448577881 * (sPipeParameter_a(ips1, 1) ^ 2) * sSectionPipeData_a(J1inDex, 3) / 144
+            If Not sSectionPipeData_a(J1Index, 3) = 900 And Not sSectionPipeData_a(J1Index, 11) = 9999 Then sSectionPipeData_a(J1Index, 15) = 0.7853982448577881 * (sPipeParameter_a(ips1, 1) ^ 2) * sSectionPipeData_a(J1Index, 3) / 144
         Next
     End Sub
     '*****************************************************************************************************************
@@ -97,17 +97,17 @@ Partial Module Module1
     'Finds pipe size array # for standard size pipe
     'or for equivalent pipe size.
 
-    Public Sub FindPS1(ByRef iJ1inDex As Integer, ByRef ips1 As Integer)
+    Public Sub FindPS1(ByRef iJ1Index As Integer, ByRef ips1 As Integer)
         ' Column 5 below 100 is a standard size number; 100 and above holds an equivalent size
         ' offset by 100. Either way the schedule code selects a block of iIncrementPipeSizes rows.
-        If sSectionPipeData_a(iJ1inDex, 5) < 100 Then
+        If sSectionPipeData_a(iJ1Index, 5) < 100 Then
         Else
             'finds equivalent diam.
-            ips1 = CInt((sSectionPipeData_a(iJ1inDex, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iJ1inDex, 5) - 100))
+            ips1 = CInt((sSectionPipeData_a(iJ1Index, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iJ1Index, 5) - 100))
             Exit Sub
         End If
         'finds standard diam.
-        ips1 = CInt((sSectionPipeData_a(iJ1inDex, 5)) + iIncrementPipeSizes * (sSectionPipeData_a(iJ1inDex, 22) - 1))
+        ips1 = CInt((sSectionPipeData_a(iJ1Index, 5)) + iIncrementPipeSizes * (sSectionPipeData_a(iJ1Index, 22) - 1))
     End Sub
 
     '****************************************************************
@@ -146,7 +146,7 @@ Partial Module Module1
         Dim sP, sMinorPercentOfMajorFlw, sPowA, sPowB, sCorrectionFac3Lower As Single
         Dim bSmallPipeInLargeSystem As Boolean
         Dim sDifference As Single
-        Dim sPowA50, sPoB50, sPowC50, sPowD50, sPowE50 As Single
+        Dim sPowA50, sPowB50, sPowC50, sPowD50, sPowE50 As Single
         Dim sThruTeePipeDensityCorrection As Single
         Dim sPercentThruPipe As Single
         Dim i, iB As Short
@@ -179,7 +179,7 @@ Partial Module Module1
         sCorrectionFac3Lower = 2.3033
         sCorrectionFac2 = -2.2349
         sPowE50 = 0.3223
-        sPoB50 = -0.3044
+        sPowB50 = -0.3044
         sPowA50 = -0.5945
 
         'Find the identical pipe section number for the section when section being evaluated is a branch
@@ -314,7 +314,7 @@ Partial Module Module1
         sPercentThruPipe = sSectionPipeData_a(J1, 17) / sSectionPipeData_a(1, 17)
 
         ' At a ratio of 0.5 this gives 1 - (-0.3044 + 0.1612) = 1.143.
-        sThruTeePipeDensityCorrection = 1 - (sPoB50 + sPowE50 * sPercentThruPipe)
+        sThruTeePipeDensityCorrection = 1 - (sPowB50 + sPowE50 * sPercentThruPipe)
 
         'Computes correction for minor pipe at 40% to 50% and 50% to 60% thru tee-pipe.
         sCorrectionFac1 = 1 - (sPowA50 + sCorrectionFac3Lower * (sLocalPercent / 100) + sCorrectionFac2 * (sLocalPercent / 100) ^ 2)
@@ -373,9 +373,9 @@ L1:
                 If sSectionPipeData_a(iCurrentSecInd, 1) = sSectionPipeData_a(J1, 2) Then GoTo 1001
             Next J1
             errorcounter = errorcounter + 1
-            ' Messages are stored only while the counter is below 500, so erroRarray needs indices
+            ' Messages are stored only while the counter is below 500, so errorArray needs indices
             ' up to 499; the counter keeps counting past that.
-            If errorcounter < 500 Then erroRarray(errorcounter) = "NOTE: Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & "has no supply connection."
+            If errorcounter < 500 Then errorArray(errorcounter) = "NOTE: Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & "has no supply connection."
             bFAT = True
             GoTo 1000
 1001:
@@ -392,7 +392,7 @@ L1:
             Next iB
 
             errorcounter = errorcounter + 1
-            If errorcounter < 500 Then erroRarray(errorcounter) = "Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " shows tee branch with no matching branch"
+            If errorcounter < 500 Then errorArray(errorcounter) = "Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " shows tee branch with no matching branch"
             bFAT = True
             GoTo 1000
 
@@ -408,12 +408,12 @@ L1:
             If bResearchVersion Then
                 If sSectionPipeData_a(iCurrentSecInd, 16) = 1 Then
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "INFO Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " bullhead tee flow branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow"
+                    If errorcounter < 500 Then errorArray(errorcounter) = "INFO Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " bullhead tee flow branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow"
                 End If
 
                 If sSectionPipeData_a(iCurrentSecInd, 16) = 2 Then
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "INFO Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " sideoutlet tee branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow"
+                    If errorcounter < 500 Then errorArray(errorcounter) = "INFO Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " sideoutlet tee branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow"
                 End If
             End If
 
@@ -424,9 +424,9 @@ L1:
                 sLimitStr = Str(30)
                 If sPercentAtBTee < sLimit Then
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " bullhead tee minor flow branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
+                    If errorcounter < 500 Then errorArray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " bullhead tee minor flow branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
                     errorcounter = errorcounter + 1
-                    If errorcounter < 500 Then erroRarray(errorcounter) = " This is below limit of " & sLimitStr & "%"
+                    If errorcounter < 500 Then errorArray(errorcounter) = " This is below limit of " & sLimitStr & "%"
                     bFAT = True
                 End If
             End If
@@ -435,9 +435,9 @@ L1:
 
             If sSectionPipeData_a(iCurrentSecInd, 16) = 2 And sPercentAtBTee < sLimit Then
                 errorcounter = errorcounter + 1
-                If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " sideoutlet tee branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
+                If errorcounter < 500 Then errorArray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " sideoutlet tee branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
                 errorcounter = errorcounter + 1
-                If errorcounter < 500 Then erroRarray(errorcounter) = " This is below limit of " & VB6.Format(Str(sLimit / 100), "#%")
+                If errorcounter < 500 Then errorArray(errorcounter) = " This is below limit of " & VB6.Format(Str(sLimit / 100), "#%")
                 bFAT = True
             End If
 
@@ -445,9 +445,9 @@ L1:
 
             If sSectionPipeData_a(iCurrentSecInd, 16) = 2 And sPercentAtBTee > sLimit Then
                 errorcounter = errorcounter + 1
-                If errorcounter < 500 Then erroRarray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " sideoutlet tee branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
+                If errorcounter < 500 Then errorArray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " sideoutlet tee branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
                 errorcounter = errorcounter + 1
-                If errorcounter < 500 Then erroRarray(errorcounter) = " This is above limit of " & VB6.Format(Str(sLimit / 100), "#%")
+                If errorcounter < 500 Then errorArray(errorcounter) = " This is above limit of " & VB6.Format(Str(sLimit / 100), "#%")
                 bFAT = True
             End If
 1000:

@@ -8,7 +8,7 @@ Partial Module Module1
 	''' Single keeps only about seven significant digits, so the extra digits of this literal are
 	''' dropped when stored.
 	''' </summary>
-	Public Const pIe As Single = 3.14159265358979 'PI ; can use Atn(1) * 4
+	Public Const PI As Single = 3.14159265358979 'PI ; can use Atn(1) * 4
 	''' <summary>
 	''' Standard gravity in ft/s², matching the foot-based units such as the cubic-foot dead volume.
 	''' </summary>
@@ -20,10 +20,10 @@ Partial Module Module1
 	Public bBalancedTees As Boolean 'if balanced tees are used
 	Public bAutomatic As Boolean 'checks if automatic mode exists
 	Public bHose As Boolean 'checks if hosing exists
-	'UPGRADE_WARNING: Lower bound of array erroRarray was changed from 1 to 0. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE1-D904-4E26-9D5A-CC0DB5973875"'
-	Public erroRarray(500) As String
+	'UPGRADE_WARNING: Lower bound of array errorArray was changed from 1 to 0. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE1-D904-4E26-9D5A-CC0DB5973875"'
+	Public errorArray(500) As String
 	''' <summary>
-	''' Used to index erroRarray, whose valid indices run 0 to 500, so it must stay within that
+	''' Used to index errorArray, whose valid indices run 0 to 500, so it must stay within that
 	''' range.
 	''' </summary>
 	Public errorcounter As Short
@@ -44,9 +44,9 @@ Partial Module Module1
 	Public sCylinderVolume As Single 'to determine water volume of cylinder if given in mass
 	Public bFlagUnsavedData As Boolean 'To see if data was changed before extracting fine
 	'UPGRADE_WARNING: Lower bound of array sEqL was changed from 1,1 to 0,0. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE1-D904-4E26-9D5A-CC0DB5973875"'
-	Public sEql(60, 2) As Single 'equiv length array
+	Public sEqL(60, 2) As Single 'equiv length array
 	'UPGRADE_WARNING: Lower bound of array strEqL was changed from 1,1 to 0,0. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE1-D904-4E26-9D5A-CC0DB5973875"'
-	Public strEQL(60, 2) As String 'equiv length array
+	Public strEqL(60, 2) As String 'equiv length array
 	Public bContinueCalc As Boolean ' to continue the calculations after the end of liquid has come
 	'UPGRADE_WARNING: Lower bound of array strSecPipeName_a was changed from 1,1 to 0,0. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE1-D904-4E26-9D5A-CC0DB5973875"'
 	Public strSecPipeName_a(500, 2) As String 'Stores the name of the pipe
@@ -93,7 +93,7 @@ Partial Module Module1
 	Public iNumberCyl As Short 'number of cylinders
 	Public sTotalWeightDischarged As Single 'Total weight discharged for all cylinders or tanks
 	Public ValveCode As Short
-	Public bregisterNow As Boolean
+	Public bRegisterNow As Boolean
 	Public bRegistered As Boolean
 	Public bFAT As Boolean
 	Public bRateSpec As Boolean
@@ -107,11 +107,11 @@ Partial Module Module1
 	''' Private, so only code inside Module1, including its other partial files, can read or set
 	''' this.
 	''' </summary>
-	Private bConverTed As Boolean
+	Private bConverted As Boolean
 	''' <summary>
 	''' Code comparing this must use the exact lowercase text "lb" or "kg".
 	''' </summary>
 	Public strSystemType As String 'lb=imperial system, kg=metric
-	Public TpIPE As Single
+	Public TPipe As Single
 	Public sTimeDischarge As Single
 End Module

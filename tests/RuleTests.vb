@@ -56,13 +56,13 @@ Public Class RuleTests
         Sections({1, 2, 0, 100}, {2, 301, 1, 25}, {2, 302, 1, 75})
         TEESPLITCHECK()
         Assert.True(bFAT)
-        Assert.Contains(" This is below limit of  30%", erroRarray)
+        Assert.Contains(" This is below limit of  30%", errorArray)
         Sections({1, 2, 0, 100}, {2, 301, 2, 5}, {2, 302, 3, 95})
         TEESPLITCHECK()
-        Assert.Contains(" This is below limit of 10%", erroRarray)
+        Assert.Contains(" This is below limit of 10%", errorArray)
         Sections({1, 2, 0, 100}, {2, 301, 2, 40}, {2, 302, 3, 60})
         TEESPLITCHECK()
-        Assert.Contains(" This is above limit of 35%", erroRarray)
+        Assert.Contains(" This is above limit of 35%", errorArray)
         Sections({1, 2, 0, 100}, {2, 301, 2, 20}, {2, 302, 3, 80})
         TEESPLITCHECK()
         Assert.Equal(0, errorcounter)
@@ -87,7 +87,7 @@ Public Class RuleTests
         sSectionPipeData_a(3, 3) = 12
         UnBalancedCheck(2, counter)
         Assert.False(bBalancedTees)
-        Assert.Contains("WARNING: Equivalent length imbalance at Node Point  2 is 16.7%.", erroRarray)
+        Assert.Contains("WARNING: Equivalent length imbalance at Node Point  2 is 16.7%.", errorArray)
     End Sub
 
     <Fact>
