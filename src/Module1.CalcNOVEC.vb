@@ -11,17 +11,17 @@ Partial Module Module1
     ''' </summary>
     Sub CalcNOVEC()
 
-        Dim TZ, TY, TX, DELT, VELOCITYOFSOUND, PPS, TPS, VolumeTemp As Single
+        Dim TZ, TY, TX, DELT, STEPLENGTH, PPS, TPS, VolumeTemp As Single
         Dim GASTEM, PSTOP, CONV, LOWFLOWTIME, PS1, SINTER, NXR, PER As Single
         Dim CCC, TER, sFF, TQ, PP, CONVERGE, ENT, BB, CUTTE9, CUTTE8, PSBAR, ENPV, DIAPV As Single
-        Dim temp, TOREQ, FLOWFACTOR, ERRORPERCENT, MWQV, BBQV, Prom, PEX, VOLUMEbeforeTEE As Single
+        Dim temp, TOREQ, FLOWFACTOR, ERRORPERCENT, MWQV, BBQV, Prom, PEX, AGENTINPIPE As Single
         Dim WPP, GOE, VOS, GOC, BBBB, PMAX, FF1, FPV, WP, PSNPT, XTW, GHOSTITER As Single
         Dim Ysum, Elevdropsum, multiplier, Gf, TXP, MP, FRATE, SPP, V As Single
-        Dim GFF, HHHHH, NNNNN, Yxx, XXX, SSS, TXX, TTO, DIV, PERFECTFLOW, WPPP, PSTOPX, PSTOPZ As Single
+        Dim GFF, PIPELITRES, AGENTLITRES, Yxx, XXX, SSS, TXX, TTO, DIV, PERFECTFLOW, WPPP, PSTOPX, PSTOPZ As Single
         Dim TOTALFLOW, TOTALMASS, TIMEDIS, WEIGHTFLOW As Double
         Dim fnumber, ORI, SFP, ITERCOUNT, iLastBranch, iResultsFile, iDataFile, iMainEnd As Integer
         Dim nozzleno, MAXI, j, MINF, ITER, WPS, I1, IPPMAX, N, kk, k, kTee, iNozzle, jj As Integer
-        Dim BALCOUNT, iTPNO, fchoice, CCCAAA, iSec, TXTX8, L, iFeed, XPS As Integer
+        Dim BALCOUNT, iTPNO, fchoice, iEnlargeSec, iSec, TXTX8, L, iFeed, XPS As Integer
         Dim ELEVCODE As Short
         Dim bSchedule120, OVERWRITEFLAG, MBYPASS, SV, SVAP, SAD, M As Boolean
         Dim RECOMMEND, filepath, PSS As String
@@ -873,7 +873,7 @@ TeeCheck:
                                 If TPS < TPipe Then
                                     If TPS < 0 Then TPS = 0
                                     sSectionPipeData_a(I1, 18) = sSectionPipeData_a(I1, 18) + iVaporMultiplier * _
-                                        (VELOCITYOFSOUND * BB * 0.11 * sPipeParameter_a(ORI, 2) * _
+                                        (STEPLENGTH * BB * 0.11 * sPipeParameter_a(ORI, 2) * _
                                         (TPipe - TPS) / MINF)
                                 Else
                                     sSectionPipeData_a(I1, 18) = 0
@@ -890,7 +890,7 @@ TeeCheck:
                                 If TPS < TPipe Then
                                     If TPS < 0 Then TPS = 0
                                     sSectionPipeData_a(I1, 18) = sSectionPipeData_a(I1, 18) + _
-                                        iVaporMultiplier * (VELOCITYOFSOUND * BB * 0.11 * _
+                                        iVaporMultiplier * (STEPLENGTH * BB * 0.11 * _
                                         sPipeParameter_a(ORI, 2) * (TPipe - TPS) / MINF)
                                 Else
                                     sSectionPipeData_a(I1, 18) = 0
@@ -938,16 +938,16 @@ TeeCheck:
                         If N < 25 Then GoTo 4160
                         If N > WPP Then N = CInt(WPP)
 4140:
-                        ' VELOCITYOFSOUND holds the pipe length over which pressure falls by one
+                        ' STEPLENGTH holds the pipe length over which pressure falls by one
                         ' psi at the current N. MP sums these lengths until it reaches the
                         ' equivalent length ENT. N indexes sDensity_a, so N - 1 must stay at 21 or
                         ' above, which is the lowest filled index.
-                        VELOCITYOFSOUND = -CUTTE9 * (sSectionPipeData_a(I1, 31) * sDensity_a(N) - sSectionPipeData_a(I1, 31) * sDensity_a(N - 1)) / _
+                        STEPLENGTH = -CUTTE9 * (sSectionPipeData_a(I1, 31) * sDensity_a(N) - sSectionPipeData_a(I1, 31) * sDensity_a(N - 1)) / _
                             (0.5 * (sSectionPipeData_a(I1, 31) * sDensity_a(N) + sSectionPipeData_a(I1, 31) * sDensity_a(N - 1))) + _
                             CUTTE8 * sSectionPipeData_a(I1, 31) * sDensity_a(N) / ENPV
-                        Select Case VELOCITYOFSOUND
+                        Select Case STEPLENGTH
                             Case Is > ENT
-                                VELOCITYOFSOUND = ENT
+                                STEPLENGTH = ENT
                             Case Is < 0
                                 GoTo 4160
                         End Select
@@ -958,7 +958,7 @@ TeeCheck:
                             ' by flow to give the section time in column 26. After the march,
                             ' column 18 is reused for discharged mass.
                             sSectionPipeData_a(I1, 18) = sSectionPipeData_a(I1, 18) + iVaporMultiplier * _
-                                (VELOCITYOFSOUND * BB * 0.11 * sPipeParameter_a(ORI, 2) * _
+                                (STEPLENGTH * BB * 0.11 * sPipeParameter_a(ORI, 2) * _
                                 (TPipe - TPS) / MINF)
                         Else
                             sSectionPipeData_a(I1, 18) = 0
@@ -966,10 +966,10 @@ TeeCheck:
                         ' When MP passes ENT, the section end lies inside the last one-psi step.
                         ' One more psi is taken off only if the overshoot MP - ENT is at least
                         ' half of that step.
-                        MP = MP + VELOCITYOFSOUND
+                        MP = MP + STEPLENGTH
                         Select Case MP
                             Case Is >= ENT
-                                If VELOCITYOFSOUND / 2 <= MP - ENT Then N = N - 1
+                                If STEPLENGTH / 2 <= MP - ENT Then N = N - 1
                                 GoTo 4180
                         End Select
                         N = N - 1
@@ -1028,7 +1028,7 @@ TeeCheck:
                         ' fixed or maximum sizes.
                         SAD = False
                         SPP = 0
-                        CCCAAA = 0
+                        iEnlargeSec = 0
                         For iSec = I1 To 1 Step -1
                             If bPipeSizeFixed(iSec) = False Then
                                 If sSectionPipeData_a(iSec, 5) > 100 Then
@@ -1055,7 +1055,7 @@ TeeCheck:
                                 If sSectionPipeData_a(iSec, 5) = 8 Then GoTo 4172
                             End If
                             SPP = FRATE
-                            CCCAAA = iSec
+                            iEnlargeSec = iSec
                             SAD = True
 4172:
                         Next iSec
@@ -1115,7 +1115,7 @@ TeeCheck:
 4173:
                         ' One size up, then the whole pressure march restarts from the reset at
                         ' 4231.
-                        sSectionPipeData_a(CCCAAA, 5) = sSectionPipeData_a(CCCAAA, 5) + 1
+                        sSectionPipeData_a(iEnlargeSec, 5) = sSectionPipeData_a(iEnlargeSec, 5) + 1
                         GoTo 4231
 4180:
                         ' The end pressure is never stored above the start pressure.
@@ -1146,13 +1146,13 @@ TeeCheck:
                     ' densities, summed from the last section down to section 2. Partial-manifold
                     ' sections (some but not all cylinders flowing) are totalled apart so they can
                     ' be scaled to the full cylinder count.
-                    VOLUMEbeforeTEE = 0
+                    AGENTINPIPE = 0
                     VolumeTemp = 0
                     PSTOPX = 0
                     PSTOPZ = 0
                     PIPEVOLUME()
                     For iCurrentSecInd = iTotNumberOfSections To 2 Step -1
-                        VOLUMEbeforeTEE = VOLUMEbeforeTEE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                        AGENTINPIPE = AGENTINPIPE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
                         VolumeTemp = VolumeTemp + sSectionPipeData_a(iCurrentSecInd, 15)
                         If sSectionPipeData_a(iCurrentSecInd, 24) > 0 And sSectionPipeData_a(iCurrentSecInd, 24) < iNumberCyl Then
                             PSTOPX = PSTOPX + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
@@ -1170,7 +1170,7 @@ TeeCheck:
                                 ' skips a row that is no manifold (count 0).
                                 If sSectionPipeData_a(iCurrentSecInd - 1, 24) > 0 And sSectionPipeData_a(iCurrentSecInd - 1, 24) < iNumberCyl - 1 Then
                                     PSTOPX = PSTOPX / sSectionPipeData_a(iCurrentSecInd - 1, 24)
-                                    VOLUMEbeforeTEE = VOLUMEbeforeTEE + PSTOPX * iNumberCyl
+                                    AGENTINPIPE = AGENTINPIPE + PSTOPX * iNumberCyl
                                     PSTOPZ = PSTOPZ / sSectionPipeData_a(iCurrentSecInd - 1, 24)
                                     PSTOPZ = PSTOPZ * iNumberCyl
                                     VolumeTemp = VolumeTemp + PSTOPZ
@@ -1180,12 +1180,12 @@ TeeCheck:
                         Next iCurrentSecInd
                     End If
                     ' Dead volume is counted at section 1's end density.
-                    VOLUMEbeforeTEE = VOLUMEbeforeTEE + sDeadVolume * sDensity_a(CInt(sSectionPipeData_a(1, 14)))
+                    AGENTINPIPE = AGENTINPIPE + sDeadVolume * sDensity_a(CInt(sSectionPipeData_a(1, 14)))
                     VolumeTemp = VolumeTemp + sDeadVolume
                     ' CCC is the fraction of stored agent held in the pipe. It feeds the next
                     ' reference pressure PMAX + BBBB * CCC and the switch to the extended method
                     ' above 0.8.
-                    CCC = VOLUMEbeforeTEE / (iNumberCyl * sWeightInCyl)
+                    CCC = AGENTINPIPE / (iNumberCyl * sWeightInCyl)
                     ' Volume the stored agent would fill at the start pressure.
                     PSNPT = iNumberCyl * sWeightInCyl / sDensity_a(CInt(sSectionPipeData_a(1, 17)))
                     ' PSTOP is pipe volume minus the volume the stored agent would fill at the
@@ -1196,12 +1196,12 @@ TeeCheck:
                     FPV = 74.327 * Math.Exp(-1.144 * sFillDensity)
                     If bExtendedPipe = True Then
                         GFF = iNumberCyl * sCylinderVolume
-                        HHHHH = VolumeTemp / 0.03531467
-                        NNNNN = PSNPT / 0.03531467
+                        PIPELITRES = VolumeTemp / 0.03531467
+                        AGENTLITRES = PSNPT / 0.03531467
                         ' GASTEM compares the volume open to the gas with the cylinder volume in
                         ' litres. Only half of the liquid volume is subtracted here. It is
                         ' reported as Omega.
-                        GASTEM = (GFF + HHHHH - 0.5 * NNNNN) / GFF
+                        GASTEM = (GFF + PIPELITRES - 0.5 * AGENTLITRES) / GFF
                         FF1 = 1.0543 * GASTEM - 0.0736
                         XTW = FPV * (1 / FF1)
                         ' p8 takes FPV / FF1, converted with 14.5 psi per bar.
@@ -1238,7 +1238,7 @@ TeeCheck:
                         ' More than 80% agent in pipe (110% in the research version) needs the
                         ' extended method.
                         If CCC > PER Then
-                            CCC = VOLUMEbeforeTEE / (iNumberCyl * sWeightInCyl)
+                            CCC = AGENTINPIPE / (iNumberCyl * sWeightInCyl)
                             errorcounter = errorcounter + 1
                             If errorcounter < 500 Then
                                 errorArray(errorcounter) = "Percent in pipe estimated at " & VB6.Format(Str(CCC), "0.0%")
@@ -1622,13 +1622,13 @@ PexCalc:
                 TOTALMASS = iNumberCyl * sWeightInCyl * sFF - TX
                 TOTALFLOW = TOTALMASS / TER
                 sEndofLiquidTime = TY + TOTALFLOW
-                VOLUMEbeforeTEE = 0
+                AGENTINPIPE = 0
                 VolumeTemp = 0
                 PSTOPZ = 0
                 PSTOPX = 0
                 PIPEVOLUME()
                 For iCurrentSecInd = iTotNumberOfSections To 2 Step -1
-                    VOLUMEbeforeTEE = VOLUMEbeforeTEE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                    AGENTINPIPE = AGENTINPIPE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
                     ' Column 32 is agent mass in the section and column 33 is that mass over its
                     ' flow, a residence time.
                     sSectionPipeData_a(iCurrentSecInd, 32) = sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
@@ -1645,7 +1645,7 @@ PexCalc:
                         If sSectionPipeData_a(iCurrentSecInd, 24) = iNumberCyl Then
                             If sSectionPipeData_a(iCurrentSecInd - 1, 24) > 0 And sSectionPipeData_a(iCurrentSecInd - 1, 24) < iNumberCyl - 1 Then
                                 PSTOPX = PSTOPX / sSectionPipeData_a(iCurrentSecInd - 1, 24)
-                                VOLUMEbeforeTEE = VOLUMEbeforeTEE + PSTOPX * iNumberCyl
+                                AGENTINPIPE = AGENTINPIPE + PSTOPX * iNumberCyl
                                 PSTOPZ = PSTOPZ / sSectionPipeData_a(iCurrentSecInd - 1, 24)
                                 PSTOPZ = PSTOPZ * iNumberCyl
                                 VolumeTemp = VolumeTemp + PSTOPZ
@@ -1657,7 +1657,7 @@ PexCalc:
                 VolumeTemp = VolumeTemp + sDeadVolume
                 ' From here p8 holds the fraction of agent in pipe, not a pressure. All later
                 ' reports and limits read it that way.
-                p8 = VOLUMEbeforeTEE / (iNumberCyl * sWeightInCyl)
+                p8 = AGENTINPIPE / (iNumberCyl * sWeightInCyl)
                 ' Discharge-time factor from agent in pipe, capped at 1.3. At p8 = 0.5 it is
                 ' 1.257. At p8 = 0.2 it would be 1.40 and is clipped.
                 TPS = -0.156 * Math.Log(p8) + 1.1486

@@ -15,12 +15,12 @@ Partial Module Module1
         'Dimension variables
         Dim iSec As Short
         Dim iPipeNo As Short
-        Dim iValve As Short
+        Dim iError As Short
         Dim iFilePass As Short
-        Dim snozzleElev As Single 'Nozzle Elevation
+        Dim sEquivLength As Single 'Equivalent length
         Dim sPresDrop As Single 'Section Pressure Drop
-        Dim SDepth As Single 'Maximum Liquid Depth
-        Dim pressureSingle As Single
+        Dim sPressure As Single 'Start or end pressure
+        Dim sPipeSize As Single
 
         'If the temporary file already exists, then delete it
         If FileExist("ResultsOut.tmp") Then
@@ -45,27 +45,27 @@ Partial Module Module1
                     Case 0 To 1
                         Write(iFilePass, Str(sSectionPipeData_a(iCurrentSecInd, iSec + 1)))
                     Case 2 'column 3 is pipe name index
-                        pressureSingle = sSectionPipeData_a(iCurrentSecInd, 5)
+                        sPipeSize = sSectionPipeData_a(iCurrentSecInd, 5)
                         ' A stored index above 100 is offset by 100, e.g. 105 becomes 5.
                         If sSectionPipeData_a(iCurrentSecInd, 5) > 100 Then
-                            pressureSingle = sSectionPipeData_a(iCurrentSecInd, 5) - 100
+                            sPipeSize = sSectionPipeData_a(iCurrentSecInd, 5) - 100
                         End If
                         ' Steps up the name table by whole increments: base 5, iIncrementPipeSizes
                         ' 3 and column 22 = 2 give 5 + 3 * 1 = 8.
-                        iPipeNo = pressureSingle + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
+                        iPipeNo = sPipeSize + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
                         Write(iFilePass, strPipeNames_a(iPipeNo))
                     Case 3 'column 4 is section length
                         Write(iFilePass, Str(sSectionPipeData_a(iCurrentSecInd, 3)))
-                    Case 4 'column 5 is nozzle elevation or sectional pipe run elevation
+                    Case 4 'column 5 is equivalent length
                         ' Uses the iPipeNo set in case 2 of this same pass, so case 2 must run
                         ' before case 4. The sum matches ieq in UnBalancedCheck, and column 19 is
                         ' filled there.
-                        snozzleElev = sSectionPipeData_a(iCurrentSecInd, 3) + sSectionPipeData_a(iCurrentSecInd, 11) + _
+                        sEquivLength = sSectionPipeData_a(iCurrentSecInd, 3) + sSectionPipeData_a(iCurrentSecInd, 11) + _
                         sPipeParameter_a(iPipeNo, 1) * sSectionPipeData_a(iCurrentSecInd, 19)
-                        Write(iFilePass, Str(snozzleElev))
-                    Case 5 'column 6 is pipe flow through the section
+                        Write(iFilePass, Str(sEquivLength))
+                    Case 5 'column 6 is elevation change
                         Write(iFilePass, Str(sSectionPipeData_a(iCurrentSecInd, 4)))
-                    Case 6 'column 7 is number of valves in the section
+                    Case 6 'column 7 is cylinders or tee type
                         ' The first section is always labelled as one cylinder, whatever column 24
                         ' holds, and gets no tee type.
                         If iCurrentSecInd = 1 Then
@@ -88,16 +88,16 @@ Partial Module Module1
                                     Write(iFilePass, "0")
                             End Select
                         End If
-                    Case 7 ' column 8 is pipe length interval
-                        SDepth = sSectionPipeData_a(iCurrentSecInd, 17)
+                    Case 7 ' column 8 is start pressure
+                        sPressure = sSectionPipeData_a(iCurrentSecInd, 17)
                         ' Negative values are written as zero.
-                        If SDepth < 0 Then SDepth = 0
-                        Write(iFilePass, VB6.Format(Str(SDepth), "##.#0"))
-                    Case 8 ' column 9 is number of hangers
-                        SDepth = sSectionPipeData_a(iCurrentSecInd, 14)
-                        If SDepth < 0 Then SDepth = 0
-                        Write(iFilePass, VB6.Format(Str(SDepth), "##.#0"))
-                    Case 9 ' column 10 is just strainer equivalent length
+                        If sPressure < 0 Then sPressure = 0
+                        Write(iFilePass, VB6.Format(Str(sPressure), "##.#0"))
+                    Case 8 ' column 9 is end pressure
+                        sPressure = sSectionPipeData_a(iCurrentSecInd, 14)
+                        If sPressure < 0 Then sPressure = 0
+                        Write(iFilePass, VB6.Format(Str(sPressure), "##.#0"))
+                    Case 9 ' column 10 is flow
                         Write(iFilePass, VB6.Format(Str(sSectionPipeData_a(iCurrentSecInd, 13)), "###.0#"))
                     Case 10 'column 11 relates to the nozzle arrangement and discharge
                         ' Nozzle sections write five fields. Other sections write five zeros, so
@@ -136,13 +136,13 @@ Partial Module Module1
         Call ListErrors()
         ' Do...Loop Until runs at least once and reads indices 0 through errorcounter inclusive,
         ' so errorArray must hold at least errorcounter + 1 entries.
-        iValve = 0
+        iError = 0
         Do
-            If Not errorArray(iValve) = "" Then
-                WriteLine(iFilePass, errorArray(iValve))
+            If Not errorArray(iError) = "" Then
+                WriteLine(iFilePass, errorArray(iError))
             End If
-            iValve = iValve + 1
-        Loop Until iValve > errorcounter
+            iError = iError + 1
+        Loop Until iError > errorcounter
 
         FileClose()
 
@@ -185,18 +185,18 @@ Start:
         InputFromFile()
         If bFAT = True Then
             'Display Error Array
-            Dim iValve As Short
+            Dim iError As Short
 
             Dim iFilePass As Short
             iFilePass = FreeFile()
             FileOpen(iFilePass, "ResultsOut.tmp", OpenMode.Append)
-            iValve = 0
+            iError = 0
             Do
-                If Not errorArray(iValve) = "" Then
-                    WriteLine(iFilePass, errorArray(iValve))
+                If Not errorArray(iError) = "" Then
+                    WriteLine(iFilePass, errorArray(iError))
                 End If
-                iValve = iValve + 1
-            Loop Until iValve > errorcounter
+                iError = iError + 1
+            Loop Until iError > errorcounter
             FileClose()
             GoTo Stop1
         End If

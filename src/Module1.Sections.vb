@@ -166,8 +166,8 @@ Partial Module Module1
             Exit Sub
         End If
 
-        Dim temp_1 As Single
-        Dim temp_2 As Single
+        Dim sSplitPercent As Single
+        Dim sSplitRatio As Single
         ' These coefficients depend only on fill density. At 0.5, sP = -0.438 and sPowB = 0.315.
         sP = (-0.26 * (sFillDensity ^ 2)) + (0.0091 * sFillDensity) - 0.3773
         sPowB = (0.2 * (sFillDensity ^ 2)) - (0.17 * sFillDensity) + 0.35
@@ -230,17 +230,17 @@ Partial Module Module1
             ' complement, capped at 50. Example: own 25 gives 0.25, own 70 gives 0.30, and own 20
             ' on a type 3 tee gives 80, capped to 0.50.
             If sSectionPipeData_a(J1, 16) = 2 And sMinorPercentOfMajorFlw <= 40 Then    'sideoutlet tee branch
-                temp_1 = sMinorPercentOfMajorFlw
+                sSplitPercent = sMinorPercentOfMajorFlw
             Else
-                temp_1 = 100 - sMinorPercentOfMajorFlw
+                sSplitPercent = 100 - sMinorPercentOfMajorFlw
             End If
 
-            Select Case temp_1
+            Select Case sSplitPercent
                 Case Is > 50
-                    temp_1 = 50
+                    sSplitPercent = 50
             End Select
 
-            temp_2 = temp_1 / 100
+            sSplitRatio = sSplitPercent / 100
 
             ' Row 1 is the reference for column 17, so it must stay first; a zero there makes the
             ' ratio infinite.
@@ -254,7 +254,7 @@ Partial Module Module1
                     sThruTeePipeDensityCorrection = 0.9
             End Select
 
-            sCorrectionFac1 = 1 - (sPowA * (temp_2 ^ 2) + sP * temp_2 + sPowB)
+            sCorrectionFac1 = 1 - (sPowA * (sSplitRatio ^ 2) + sP * sSplitRatio + sPowB)
 
             ' Case 0.4 To 0.55 includes both ends, and densities above 0.55 up to 1.2 fall to Case
             ' Else. A negative sCorrectionFac1 raised to these fractional powers gives NaN.
@@ -291,7 +291,7 @@ Partial Module Module1
 
             ' The floor comes after all multipliers, so it bounds the final factor whenever the
             ' share used exceeds 20 percent.
-            If (temp_2 > 0.2) And (sCorrectionFac1 < 0.525) Then sCorrectionFac1 = 0.525
+            If (sSplitRatio > 0.2) And (sCorrectionFac1 < 0.525) Then sCorrectionFac1 = 0.525
 
             ' Type 3 tees do not store this value; it becomes the sibling-flow factor in the
             ' balance at L1.
