@@ -14,7 +14,7 @@ Partial Module Module1
         Dim TZ, TY, TX, DELT, STEPLENGTH, PPS, TPS, VolumeTemp As Single
         Dim GASTEM, PSTOP, CONV, LOWFLOWTIME, PS1, SINTER, NXR, PER As Single
         Dim CCC, TER, sFF, TQ, PP, CONVERGE, ENT, BB, CUTTE9, CUTTE8, PSBAR, ENPV, DIAPV As Single
-        Dim temp, TOREQ, FLOWFACTOR, ERRORPERCENT, MWQV, BBQV, Prom, PEX, AGENTINPIPE As Single
+        Dim TOREQ, FLOWFACTOR, ERRORPERCENT, MWQV, BBQV, Prom, PEX, AGENTINPIPE As Single
         Dim WPP, GOE, VOS, GOC, BBBB, PMAX, FF1, FPV, WP, PSNPT, XTW, GHOSTITER As Single
         Dim Ysum, Elevdropsum, multiplier, Gf, TXP, MP, FRATE, SPP, V As Single
         Dim GFF, PIPELITRES, AGENTLITRES, Yxx, XXX, SSS, TXX, TTO, DIV, PERFECTFLOW, WPPP, PSTOPX, PSTOPZ As Single
@@ -24,7 +24,7 @@ Partial Module Module1
         Dim BALCOUNT, iTPNO, fchoice, iEnlargeSec, iSec, TXTX8, L, iFeed, XPS As Integer
         Dim ELEVCODE As Short
         Dim bSchedule120, OVERWRITEFLAG, MBYPASS, SV, SVAP, SAD, M As Boolean
-        Dim RECOMMEND, filepath, PSS As String
+        Dim RECOMMEND, filepath As String
         Dim Pexit(900, 6) As Single
         Dim bSectionFlag(500) As Boolean
 
@@ -122,9 +122,7 @@ Partial Module Module1
             ' An end node of 301 or more marks a nozzle section everywhere in this routine.
             If sSectionPipeData_a(iCurrentSecInd, 2) >= 301 Then
                 If Not bResearchVersion And bFixCode Then
-                    temp = sSectionPipeData_a(iCurrentSecInd, 29)
-                    RoundToTenth(temp)
-                    sSectionPipeData_a(iCurrentSecInd, 29) = temp
+                    RoundToTenth(sSectionPipeData_a(iCurrentSecInd, 29))
                 End If
                 nozzleno = nozzleno + 1
                 Select Case bNozzlePort16(iCurrentSecInd)
@@ -608,7 +606,7 @@ StartCalc:
                 sSectionPipeData_a(iCurrentSecInd, 13) = sSectionPipeData_a(iCurrentSecInd, 10) / TIMEDIS
                 GoTo 2519
 2518:
-                ORI = CInt((sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100))
+                ORI = (sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100)
                 sSectionPipeData_a(iCurrentSecInd, 13) = GOC * (13.449159544944763 * (sSectionPipeData_a(iCurrentSecInd, 29) / 25.4) ^ 2) / 60
 2519:
             Next iCurrentSecInd
@@ -699,10 +697,10 @@ StartCalc:
                             ' flow limit, 6.7 times the minimum-flow polynomial, is at or below
                             ' the section flow. If none qualifies, size 3 is used.
                             L = iIncrementPipeSizes + 1
-                            TXTX8 = CInt(L + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1))
+                            TXTX8 = L + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
                             Do
                                 L = L - 1
-                                ORI = CInt(L + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1))
+                                ORI = L + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
                                 V = 6.7 * (4.2065 * sPipeParameter_a(ORI, 1) ^ 2 - 0.6064 * sPipeParameter_a(ORI, 1) + 0.294)
                                 If L = 0 Then
                                     L = 3
@@ -790,7 +788,7 @@ StartCalc:
 9901:
                         ' A section starts at its feed's end pressure.
                         sSectionPipeData_a(I1, 17) = sSectionPipeData_a(j, 14)
-                        N = CInt(sSectionPipeData_a(I1, 17))
+                        N = sSectionPipeData_a(I1, 17)
                         If sSectionPipeData_a(I1, 16) <= 0 Then GoTo 4121
 563:
                         ' Checks that a section with a tee code has a sibling sharing its start
@@ -814,11 +812,11 @@ TeeCheck:
 4121:
                         ' Fixed sizes drop the +100 marker to reach the table row.
                         If sSectionPipeData_a(I1, 5) >= 100 Then
-                            ORI = CInt((sSectionPipeData_a(I1, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(I1, 5) - 100))
+                            ORI = (sSectionPipeData_a(I1, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(I1, 5) - 100)
                             GoTo 4126
                         End If
 4125:
-                        ORI = CInt(sSectionPipeData_a(I1, 5) + iIncrementPipeSizes * (sSectionPipeData_a(I1, 22) - 1))
+                        ORI = sSectionPipeData_a(I1, 5) + iIncrementPipeSizes * (sSectionPipeData_a(I1, 22) - 1)
 4126:
                         ' ENT is the equivalent length: actual length, added length, and diameter
                         ' times the fitting factor. BB is the share of ENT that is real pipe.
@@ -868,7 +866,7 @@ TeeCheck:
                         ' inside PSTOP keep their start pressure and only add the column-18 term.
                         If bExtendedPipe And Not SVAP Then
                             If I1 = 1 Then
-                                N = CInt(WPP)
+                                N = WPP
                                 TPS = TPipe - 10
                                 If TPS < TPipe Then
                                     If TPS < 0 Then TPS = 0
@@ -911,7 +909,7 @@ TeeCheck:
                                 RECOMMEND = "Liquid NOVEC - nitrogen interface is " & VB6.Format(Str(MP * 0.3048), "0.0") _
                                     & " meters from inlet to pipe section " & Str(sSectionPipeData_a(I1, 1)) & _
                                     "  - " & Str(sSectionPipeData_a(I1, 2))
-                                ELEVCODE = CShort(I1)
+                                ELEVCODE = I1
                             End If
                         End If
                         ' DIAPV is checked before CShort, which would overflow above 32767.
@@ -928,7 +926,7 @@ TeeCheck:
                         End If
                         If sSectionPipeData_a(I1, 16) = 1 Or sSectionPipeData_a(I1, 16) = 2 Then DELT = Int(0.5 * sSectionPipeData_a(j, 26))
                         If I1 = 1 Then DELT = 0
-                        N = CInt(N + DELT - sSectionPipeData_a(I1, 25))
+                        N = N + DELT - sSectionPipeData_a(I1, 25)
                         ' Below 71 psia at the section start the march counts as failed.
                         If N < 71 Then GoTo 4160
                         ' Elevation head in psi is density * rise / 144. A rise lowers the
@@ -936,7 +934,7 @@ TeeCheck:
                         WPS = CShort(sSectionPipeData_a(I1, 31) * sDensity_a(N) * sSectionPipeData_a(I1, 4) / 144)
                         N = N - WPS
                         If N < 25 Then GoTo 4160
-                        If N > WPP Then N = CInt(WPP)
+                        If N > WPP Then N = WPP
 4140:
                         ' STEPLENGTH holds the pipe length over which pressure falls by one
                         ' psi at the current N. MP sums these lengths until it reaches the
@@ -1037,7 +1035,7 @@ TeeCheck:
                             End If
                             If sSectionPipeData_a(iSec, 5) > 100 Then GoTo 4172
                             If sSectionPipeData_a(iSec, 5) = iIncrementPipeSizes Then GoTo 4172
-                            TXTX8 = CInt(sSectionPipeData_a(iSec, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iSec, 22) - 1) + 1)
+                            TXTX8 = sSectionPipeData_a(iSec, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iSec, 22) - 1) + 1
                             If bExtendedPipe = True Then
                                 V = 4.2065 * sPipeParameter_a(TXTX8, 1) ^ 2 - 0.6064 * sPipeParameter_a(TXTX8, 1) + 0.294
                             Else
@@ -1152,10 +1150,10 @@ TeeCheck:
                     PSTOPZ = 0
                     PIPEVOLUME()
                     For iCurrentSecInd = iTotNumberOfSections To 2 Step -1
-                        AGENTINPIPE = AGENTINPIPE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                        AGENTINPIPE = AGENTINPIPE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(sSectionPipeData_a(iCurrentSecInd, 17)) + sDensity_a(sSectionPipeData_a(iCurrentSecInd, 14)))
                         VolumeTemp = VolumeTemp + sSectionPipeData_a(iCurrentSecInd, 15)
                         If sSectionPipeData_a(iCurrentSecInd, 24) > 0 And sSectionPipeData_a(iCurrentSecInd, 24) < iNumberCyl Then
-                            PSTOPX = PSTOPX + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                            PSTOPX = PSTOPX + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(sSectionPipeData_a(iCurrentSecInd, 17)) + sDensity_a(sSectionPipeData_a(iCurrentSecInd, 14)))
                             PSTOPZ = PSTOPZ + sSectionPipeData_a(iCurrentSecInd, 15)
                         End If
                     Next iCurrentSecInd
@@ -1180,14 +1178,14 @@ TeeCheck:
                         Next iCurrentSecInd
                     End If
                     ' Dead volume is counted at section 1's end density.
-                    AGENTINPIPE = AGENTINPIPE + sDeadVolume * sDensity_a(CInt(sSectionPipeData_a(1, 14)))
+                    AGENTINPIPE = AGENTINPIPE + sDeadVolume * sDensity_a(sSectionPipeData_a(1, 14))
                     VolumeTemp = VolumeTemp + sDeadVolume
                     ' CCC is the fraction of stored agent held in the pipe. It feeds the next
                     ' reference pressure PMAX + BBBB * CCC and the switch to the extended method
                     ' above 0.8.
                     CCC = AGENTINPIPE / (iNumberCyl * sWeightInCyl)
                     ' Volume the stored agent would fill at the start pressure.
-                    PSNPT = iNumberCyl * sWeightInCyl / sDensity_a(CInt(sSectionPipeData_a(1, 17)))
+                    PSNPT = iNumberCyl * sWeightInCyl / sDensity_a(sSectionPipeData_a(1, 17))
                     ' PSTOP is pipe volume minus the volume the stored agent would fill at the
                     ' start pressure. In extended mode, sections whose running volume WP stays
                     ' below PSTOP are treated as ahead of the liquid, and the march skips them.
@@ -1312,15 +1310,15 @@ TeeCheck:
 5000:
                         For iCurrentSecInd = iTotNumberOfSections To 1 Step -1
                             If sSectionPipeData_a(iCurrentSecInd, 5) > 100 Then
-                                ORI = CInt((sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100))
+                                ORI = (sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100)
                             End If
                             If sSectionPipeData_a(iCurrentSecInd, 2) < 301 Then GoTo 5010
                             If sSectionPipeData_a(iCurrentSecInd, 5) < 100 Then
-                                ORI = CInt(sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1))
+                                ORI = sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
                             End If
                             ' Flow per unit pipe area at the nozzle pressure, with the discharge
                             ' coefficient taken as 1. VOS is the effective area the nozzle needs.
-                            TPS = sSectionPipeData_a(iCurrentSecInd, 31) ^ 0.5 * sSpecificRate_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))) * 0.7853982448577881 * sPipeParameter_a(ORI, 1) ^ 2
+                            TPS = sSectionPipeData_a(iCurrentSecInd, 31) ^ 0.5 * sSpecificRate_a(sSectionPipeData_a(iCurrentSecInd, 14)) * 0.7853982448577881 * sPipeParameter_a(ORI, 1) ^ 2
                             TPS = sSectionPipeData_a(iCurrentSecInd, 13) / TPS
                             VOS = TPS * PI4 * sPipeParameter_a(ORI, 1) ^ 2
                             GOC = 0.5791
@@ -1362,9 +1360,7 @@ TeeCheck:
                                     sSectionPipeData_a(iCurrentSecInd, 29) = (sSectionPipeData_a(iCurrentSecInd, 30) ^ 2 / 16) ^ 0.5
                             End Select
                             sSectionPipeData_a(iCurrentSecInd, 29) = 25.4 * sSectionPipeData_a(iCurrentSecInd, 29)
-                            temp = sSectionPipeData_a(iCurrentSecInd, 29)
-                            RoundToTenth(temp)
-                            sSectionPipeData_a(iCurrentSecInd, 29) = temp
+                            RoundToTenth(sSectionPipeData_a(iCurrentSecInd, 29))
                             Select Case bNozzlePort16(iCurrentSecInd)
                                 Case False
                                     sSectionPipeData_a(iCurrentSecInd, 30) = (7 * sSectionPipeData_a(iCurrentSecInd, 29) ^ 2) ^ 0.5
@@ -1397,15 +1393,15 @@ TeeCheck:
                         If sSectionPipeData_a(iCurrentSecInd, 2) < 301 Then GoTo 6100
                         If sSectionPipeData_a(iCurrentSecInd, 5) >= 100 Then
                             PPS = sSectionPipeData_a(iCurrentSecInd, 13)
-                            ORI = CInt((sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100))
+                            ORI = (sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100)
                             GoTo 6026
                         End If
 6025:
                         If sSectionPipeData_a(iCurrentSecInd, 5) < 100 Then
-                            ORI = CInt(sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1))
+                            ORI = sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
                         End If
 6026:
-                        N = CInt(sSectionPipeData_a(iCurrentSecInd, 14))
+                        N = sSectionPipeData_a(iCurrentSecInd, 14)
                         XXX = sSectionPipeData_a(iCurrentSecInd, 30) / 25.4 / sPipeParameter_a(ORI, 1)
                         GOC = -0.2095 * XXX ^ 2 + 0.0807 * XXX + 0.5731
                         Prom = sSectionPipeData_a(iCurrentSecInd, 31) ^ 0.5 * sSpecificRate_a(N) * 0.7853982448577881 * GOC * (sSectionPipeData_a(iCurrentSecInd, 30) / 25.4) ^ 2
@@ -1450,14 +1446,14 @@ TeeCheck:
                             If sSectionPipeData_a(iCurrentSecInd, 2) < 301 Then Continue For
                             If sSectionPipeData_a(iCurrentSecInd, 5) >= 100 Then
                                 PPS = sSectionPipeData_a(iCurrentSecInd, 13)
-                                ORI = CInt((sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100))
+                                ORI = (sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100)
                                 GoTo PexCalc
                             End If
                             If sSectionPipeData_a(iCurrentSecInd, 5) < 100 Then
-                                ORI = CInt(sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1))
+                                ORI = sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
                             End If
 PexCalc:
-                            N = CInt(sSectionPipeData_a(iCurrentSecInd, 14))
+                            N = sSectionPipeData_a(iCurrentSecInd, 14)
                             XXX = sSectionPipeData_a(iCurrentSecInd, 30) / 25.4 / sPipeParameter_a(ORI, 1)
                             GOC = -0.2095 * XXX ^ 2 + 0.0807 * XXX + 0.5731
                             Prom = sSectionPipeData_a(iCurrentSecInd, 31) ^ 0.5 * sSpecificRate_a(N) * 0.7853982448577881 * GOC * (sSectionPipeData_a(iCurrentSecInd, 30) / 25.4) ^ 2
@@ -1555,8 +1551,8 @@ PexCalc:
                 TQ = 0
                 TX = 0
                 For iCurrentSecInd = 1 To iTotNumberOfSections
-                    If sSectionPipeData_a(iCurrentSecInd, 5) > 100 Then ORI = CInt((sSectionPipeData_a(iCurrentSecInd, 22) - 1) * _
-                       iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100))
+                    If sSectionPipeData_a(iCurrentSecInd, 5) > 100 Then ORI = (sSectionPipeData_a(iCurrentSecInd, 22) - 1) * _
+                       iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100)
                     TQ = TQ + sSectionPipeData_a(iCurrentSecInd, 18)
                     sSectionPipeData_a(iCurrentSecInd, 26) = sSectionPipeData_a(iCurrentSecInd, 18) / (sSectionPipeData_a(iCurrentSecInd, 13) * SINTER)
                 Next iCurrentSecInd
@@ -1628,14 +1624,14 @@ PexCalc:
                 PSTOPX = 0
                 PIPEVOLUME()
                 For iCurrentSecInd = iTotNumberOfSections To 2 Step -1
-                    AGENTINPIPE = AGENTINPIPE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                    AGENTINPIPE = AGENTINPIPE + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(sSectionPipeData_a(iCurrentSecInd, 17)) + sDensity_a(sSectionPipeData_a(iCurrentSecInd, 14)))
                     ' Column 32 is agent mass in the section and column 33 is that mass over its
                     ' flow, a residence time.
-                    sSectionPipeData_a(iCurrentSecInd, 32) = sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                    sSectionPipeData_a(iCurrentSecInd, 32) = sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * (sDensity_a(sSectionPipeData_a(iCurrentSecInd, 17)) + sDensity_a(sSectionPipeData_a(iCurrentSecInd, 14)))
                     sSectionPipeData_a(iCurrentSecInd, 33) = sSectionPipeData_a(iCurrentSecInd, 32) / sSectionPipeData_a(iCurrentSecInd, 13)
                     VolumeTemp = VolumeTemp + sSectionPipeData_a(iCurrentSecInd, 15)
                     If sSectionPipeData_a(iCurrentSecInd, 24) > 0 And sSectionPipeData_a(iCurrentSecInd, 24) < iNumberCyl Then
-                        PSTOPX = PSTOPX + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 17))) + sDensity_a(CInt(sSectionPipeData_a(iCurrentSecInd, 14))))
+                        PSTOPX = PSTOPX + sSectionPipeData_a(iCurrentSecInd, 15) * 0.5 * sSectionPipeData_a(iCurrentSecInd, 31) * (sDensity_a(sSectionPipeData_a(iCurrentSecInd, 17)) + sDensity_a(sSectionPipeData_a(iCurrentSecInd, 14)))
                         PSTOPZ = PSTOPZ + sSectionPipeData_a(iCurrentSecInd, 15)
                     End If
                 Next iCurrentSecInd
@@ -1852,7 +1848,7 @@ BalanceCheck:
                     If sEndofLiquidTime > 8 Then sEndofLiquidTime = sEndofLiquidTime * 1.05
                 End If
                 ' TPS is the discharge period after the last arrival.
-                TPS = CSng(sEndofLiquidTime - TY)
+                TPS = sEndofLiquidTime - TY
 TimeCheck:
                 ' A design discharge of 10 s or more shortens the target time by 10% of the excess
                 ' (10 s target, 11 s result gives 9.9) and reruns.
@@ -2056,10 +2052,10 @@ DeadVolumeCheck:
         End Select
         ' Discharge time runs from the last arrival. If that is over 10 s, it runs from the first
         ' arrival. It must lie between 5 and 10 s, with 0.01 s leeway.
-        TPS = CSng(sEndofLiquidTime - TY)
+        TPS = sEndofLiquidTime - TY
         Select Case TPS
             Case Is > 10
-                TPS = CSng(sEndofLiquidTime - TZ)
+                TPS = sEndofLiquidTime - TZ
         End Select
         Select Case TPS
             Case Is < 5
@@ -2122,18 +2118,18 @@ DeadVolumeCheck:
         ' the equivalent orifice in inches (0.03936996 in per mm). Pipes use the inside diameter
         ' from the row FindPS1 leaves in ORI.
         For L = 1 To iTotNumberOfSections
-            PERFECTFLOW = Math.Pow(4636.8 * sSectionPipeData_a(L, 14) * 1.4578 / sDensity_a(CInt(sSectionPipeData_a(L, 14))), 0.5)
+            PERFECTFLOW = Math.Pow(4636.8 * sSectionPipeData_a(L, 14) * 1.4578 / sDensity_a(sSectionPipeData_a(L, 14)), 0.5)
             If sSectionPipeData_a(L, 2) > 300 Then
                 If bNozzlePort16(L) = True Then
                     GOE = Math.Pow(16 * (0.03936996 * sSectionPipeData_a(L, 29)) ^ 2, 0.5)
                 Else
                     GOE = Math.Pow(7 * (0.03936996 * sSectionPipeData_a(L, 29)) ^ 2, 0.5)
                 End If
-                NXR = 183.3 * sSectionPipeData_a(L, 13) / (sDensity_a(CInt(sSectionPipeData_a(L, 14))) * GOE ^ 2)
+                NXR = 183.3 * sSectionPipeData_a(L, 13) / (sDensity_a(sSectionPipeData_a(L, 14)) * GOE ^ 2)
             End If
             If sSectionPipeData_a(L, 2) <= 300 Then
                 FindPS1(L, ORI)
-                NXR = 183.3 * sSectionPipeData_a(L, 13) / (sDensity_a(CInt(sSectionPipeData_a(L, 14))) * sPipeParameter_a(ORI, 1) ^ 2)
+                NXR = 183.3 * sSectionPipeData_a(L, 13) / (sDensity_a(sSectionPipeData_a(L, 14)) * sPipeParameter_a(ORI, 1) ^ 2)
             End If
             If NXR / PERFECTFLOW > 0.75 Then
                 errorcounter = errorcounter + 1
@@ -2168,8 +2164,7 @@ DeadVolumeCheck:
                         PS1 = sSectionPipeData_a(iCurrentSecInd, 14) / sSectionPipeData_a(1, 17)
                 End Select
                 ' The ratio is rounded to two decimals before the 40% test.
-                PSS = VB6.Format(Str(PS1), "0.00")
-                PS1 = Val(PSS)
+                PS1 = Val(VB6.Format(Str(PS1), "0.00"))
                 Select Case PS1
                     Case Is < 0.4!
                         bFAT = True
@@ -2274,10 +2269,10 @@ DeadVolumeCheck:
             If sSectionPipeData_a(iCurrentSecInd, 5) = 1 Then Continue For
             If sSectionPipeData_a(iCurrentSecInd, 11) > 0.05 And sSectionPipeData_a(iCurrentSecInd, 3) < 4 Then Continue For
             If sSectionPipeData_a(iCurrentSecInd, 5) < 100 Then GoTo 16025
-            TXTX8 = CInt((sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100))
+            TXTX8 = (sSectionPipeData_a(iCurrentSecInd, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iCurrentSecInd, 5) - 100)
             GoTo 16026
 16025:
-            TXTX8 = CInt(sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1))
+            TXTX8 = sSectionPipeData_a(iCurrentSecInd, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iCurrentSecInd, 22) - 1)
 16026:
             If bExtendedPipe = True Then
                 V = 4.2065 * sPipeParameter_a(TXTX8, 1) ^ 2 - 0.6064 * sPipeParameter_a(TXTX8, 1) + 0.294
@@ -2427,7 +2422,7 @@ FinishCalc:
                 End If
             Next iCurrentSecInd
             TPipe = (TPipe - 32) / 1.8
-            iPminimum = CShort(iPminimum * 6.894757)
+            iPminimum = iPminimum * 6.894757
         End If
 
         Call WriteResults()

@@ -103,11 +103,11 @@ Partial Module Module1
         If sSectionPipeData_a(iJ1Index, 5) < 100 Then
         Else
             'finds equivalent diam.
-            ips1 = CInt((sSectionPipeData_a(iJ1Index, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iJ1Index, 5) - 100))
+            ips1 = (sSectionPipeData_a(iJ1Index, 22) - 1) * iIncrementPipeSizes + (sSectionPipeData_a(iJ1Index, 5) - 100)
             Exit Sub
         End If
         'finds standard diam.
-        ips1 = CInt((sSectionPipeData_a(iJ1Index, 5)) + iIncrementPipeSizes * (sSectionPipeData_a(iJ1Index, 22) - 1))
+        ips1 = sSectionPipeData_a(iJ1Index, 5) + iIncrementPipeSizes * (sSectionPipeData_a(iJ1Index, 22) - 1)
     End Sub
 
     '****************************************************************
