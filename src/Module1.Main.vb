@@ -3,10 +3,6 @@ Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility
 Partial Module Module1
 	
-	'BLOCK ONE - VB6 Revision
-
-    'TYPE PAIR CHECKING AND CDBL FUNCTION BLOCK
-
 	'Write the hydraulic calculation results to file
     Public Sub WriteResults()
         ' Any failing statement logs one line to the results file and resumes at the next
@@ -36,7 +32,6 @@ Partial Module Module1
             WriteLine(iFilePass, "Hydraulic calculation successful")
         End If
 
-        'BLOCK SIX
         For iCurrentSecInd = 1 To iTotNumberOfSections
             ' Cases 0 to 10 write one section's fields; the WriteLine in case 10 ends the record,
             ' so each section becomes one line.
@@ -275,7 +270,6 @@ erInputFile:
         FileClose(iFileIn)
     End Sub
 	
-	'''''''''''''''BLOCK ONE - VB6 Revision
     Public Sub ClearAllArrays()
         On Error GoTo ErClearArrayHand
         bResultsExist = False

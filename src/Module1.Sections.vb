@@ -421,7 +421,7 @@ L1:
             ' with both ends allowed. Each warning writes two messages.
             If sSectionPipeData_a(iCurrentSecInd, 16) = 1 Then
                 sLimit = 30
-                sLimitStr = Str(30)
+                sLimitStr = Str(sLimit)
                 If sPercentAtBTee < sLimit Then
                     errorcounter = errorcounter + 1
                     If errorcounter < 500 Then errorArray(errorcounter) = "WARNING:  Sec " & sSectionPipeData_a(iCurrentSecInd, 1) & " to " & sSectionPipeData_a(iCurrentSecInd, 2) & " bullhead tee minor flow branch carries " & VB6.Format(Str(sPercentAtBTee), "#0.0") & " percent of flow."
